@@ -1,0 +1,138 @@
+Public Class StreamingUrlEntry
+    Inherits UrlSource
+
+    Private customTimeout As Date?
+    Private noDrm As Boolean
+
+    ''' <summary>
+    ''' Returns the time to wait for before using the link. Direct preview.mp3 links give Nothing;
+    ''' otherwise the stored timeout, which may still be unset.
+    ''' </summary>
+    Public ReadOnly Property IsUnsupportedHost As Date?
+        Get
+            Dim none As Date? = Nothing
+            If Me.IsDirectUrl AndAlso Me.ResolveUrl().Contains("preview.mp3") Then
+                Return none
+            End If
+            Return Me.customTimeout
+        End Get
+    End Property
+
+    Public Sub New(url As String, interalNameSelector As Func(Of String, String))
+        MyBase.New(url, interalNameSelector)
+        Me.noDrm = False
+    End Sub
+
+    Protected Overrides Function PromptForUrl(owner As System.Windows.Forms.IWin32Window) As String
+        Return ResolveUrl(owner, False)
+    End Function
+
+    ''' <summary>
+    ''' Nothing or a past time returns at once. Otherwise it sleeps in steps of 1% of the remaining
+    ''' time, at least 1 ms. For example, 5000 ms gives 50 ms sleeps, and progress rises about 0.01
+    ''' per step, capped at 1.
+    ''' </summary>
+    Public Shared Sub WaitForExpiry(c As ProgressOperation, dt As Date?)
+        If dt.HasValue = False Then Return
+        Dim millis = (dt.Value - Date.UtcNow).TotalMilliseconds
+        If millis < 0 Then Return
+        c.SetEnabled(True)
+        c.SetActive(True)
+        Dim slept As Int32 = 0
+        Do While slept < millis
+            Dim todo = Math.Max(millis / 100, 1)
+            System.Threading.Thread.Sleep(CInt(todo))
+            slept += todo
+            c.SetProgress(CSng(Math.Min(slept / millis, 1)))
+        Loop
+
+    End Sub
+
+    ''' <summary>
+    ''' Sets the timeout only once, as now plus the seconds after "timeout=". For example,
+    ''' timeout=30 gives now + 30 s. A non-integer value makes Integer.Parse throw.
+    ''' </summary>
+    Private Sub FillCustomTimeoutIfMissing()
+        Dim url = MyBase.ResolveUrl()
+        If url.Contains("preview.mp3") Then Return
+        If Me.customTimeout.HasValue = False Then
+            Me.customTimeout = Date.UtcNow.AddSeconds(Integer.Parse(HtmlSlicer.a(url, "timeout=", False).AsString))
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' This call fixes the timeout on first resolve. The captured text before "?timeout" is
+    ''' returned, or the whole URL when there is no match.
+    ''' </summary>
+    Public Overrides Function ResolveUrl() As String
+        Dim url = MyBase.ResolveUrl()
+        FillCustomTimeoutIfMissing()
+        Dim match As String = Bootstrap.MatchGroup(url, "^(.+)\?timeout")
+        If match Is Nothing Then Return url
+        Return match
+    End Function
+
+    Protected Overloads Function ResolveUrl(owner As System.Windows.Forms.IWin32Window, clipboardOriented As Boolean) As String
+        ' A direct URL with an unset or passed timeout resolves without showing the progress
+        ' dialog.
+        If Me.IsDirectUrl Then
+            If Not Me.customTimeout.HasValue OrElse Me.customTimeout.Value < Date.UtcNow Then
+                Return ResolveUrl()
+            End If
+        End If
+
+        Dim t As AsyncOperationBase
+        ' Only the clipboard-oriented path waits for the timeout. The plain path just resolves.
+        If clipboardOriented Then
+            t = New ProgressFunctionOperation(Of String)(AddressOf PlayUrlSelectorFromClipboard)
+        Else
+            t = New FunctionOperation(Of String)(Function() Me.ResolveUrl())
+        End If
+
+        ProgressDialog.ShowProgress(StringResources.RetrievingFullUrl, t, owner)
+        ' Every path other than t.aa() returns Nothing, and callers then stop.
+        If t.aa() Then Return DirectCast(t, IResultBox(Of String)).a()
+        If t.s() Then
+            Bootstrap.Context.akj.ReportError(StringResources.GetSongFullUrlError, t.p(), Nothing)
+            Bootstrap.LogStat("FullUrlErr", New Object() {Me.RawUrl, SearchEngine.InternalName, t.p().Message})
+            Return Nothing
+        End If
+        Return Nothing
+    End Function
+
+
+    Public Overrides Sub Play2(owner As System.Windows.Forms.IWin32Window)
+        ' Playback uses the waiting path, so the player starts only after the stored time.
+        Dim url = ResolveUrl(owner, True)
+        If url Is Nothing Then Return
+        ShellLauncher.OpenWithPreferredPlayer(StreamingProxy.ResolveStreamUrl(Me.Name, url))
+    End Sub
+
+
+    Public Overrides Sub Download(owner As System.Windows.Forms.IWin32Window)
+        ' Download resolves without waiting for the timeout.
+        Dim url = ResolveUrl(owner, False)
+        If url Is Nothing Then Return
+        FillCustomTimeoutIfMissing()
+        MyBase.Download(owner)
+    End Sub
+
+    Public Overrides Sub Enqueue(changes As ItemChanges)
+        Throw New NotSupportedException
+    End Sub
+
+
+    Private Function PlayUrlSelectorFromClipboard(t As ProgressFunctionOperation(Of String)) As String
+        ' WaitForExpiry enables the operation again once a wait is needed.
+        t.SetActive(True)
+        t.SetEnabled(False)
+        Dim url = ResolveUrl()
+
+        WaitForExpiry(t, Me.IsUnsupportedHost)
+
+
+        Return url
+    End Function
+
+
+End Class

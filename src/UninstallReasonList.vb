@@ -1,0 +1,28 @@
+Public Class UninstallReasonList
+    Inherits List(Of UninstallReason)
+
+    Public Sub New()
+    End Sub
+
+    Public Sub Populate()
+        Try
+            Dim generator = New Random()
+            Sort(Function(x As UninstallReason, y As UninstallReason)
+                     If x Is y Then
+                         Return 0
+                     End If
+                     Return generator.Next(0, 2) * 2 - 1
+                 End Function)
+        Catch ex As Exception
+        End Try
+        AddReason("Other", UpdateStrings.UninstallReasonOther, UpdateStrings.UninstallCommentsGeneric)
+    End Sub
+
+    Public Sub AddReason(ByVal id As String, ByVal text As String, ByVal comments As String)
+        Add(New UninstallReason(id, text, comments))
+    End Sub
+
+    Public Sub AddReason(ByVal id As String, ByVal text As String)
+        Add(New UninstallReason(id, text))
+    End Sub
+End Class
