@@ -23,7 +23,7 @@ Public Class AlbumSearch
     Private Function GetSearchResults(ByVal query As String) As List(Of ExtractedValue)
         Dim html As String
         Try
-            html = Http.GetPage("http://free-albums.net/index.php?search=" & Uri.EscapeDataString(query), False, "iso-8859-1")
+            html = Http.GetString("http://free-albums.net/index.php?search=" & Uri.EscapeDataString(query), False, "iso-8859-1")
         Catch ex As Exception
             ' If the Internet is reachable, the site is blamed; otherwise the connection is. The
             ' original error is kept as the inner exception.

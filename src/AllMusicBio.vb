@@ -9,11 +9,11 @@ Public Class LastFmArtistSearch
     Public Shared Function SearchArtist(ByVal artistName As String, ByVal proposedLanguage As String) As ArtistResult
 
         ' If it is an invalid site, throw the appropiate
-        If Bootstrap.Settings.a(allMusicId) Then Throw New NotSupportedException
+        If Bootstrap.Settings.ContainsInstantFix(allMusicId) Then Throw New NotSupportedException
 
         Dim sourceCode As String = String.Empty
 
-        sourceCode = Http.a("http://www.last.fm/search?q=" & Uri.EscapeDataString(artistName) & "&type=artist&setlang=" & proposedLanguage, False, Nothing)
+        sourceCode = Http.GetString("http://www.last.fm/search?q=" & Uri.EscapeDataString(artistName) & "&type=artist&setlang=" & proposedLanguage, False, Nothing)
 
         Dim info As New ArtistSearchFilter
         ' Must be set before the query below is turned into a list, because the parse step runs
@@ -22,7 +22,7 @@ Public Class LastFmArtistSearch
 
         ' Only the first five list entries are parsed, and the index each gets is its place among
         ' those five, counted before entries without an image are dropped.
-        Dim searchingArtists = New HtmlChunker(HtmlSlicer.a(sourceCode, "<div id=""artistResults""", "</ul>", False), "<li") _
+        Dim searchingArtists = New HtmlChunker(HtmlSlicer.GetBetween(sourceCode, "<div id=""artistResults""", "</ul>", False), "<li") _
                                .Take(5) _
                                .Select(AddressOf info.ParseResult) _
                                .Where(Function(result) Not result.ImageSource Is Nothing)
@@ -48,17 +48,17 @@ Public Class LastFmArtistSearch
         Next
 
         Dim artistUrl As String = "http://www.last.fm/music/" & name.ArtistPath & "?setlang=" & proposedLanguage
-        sourceCode = Http.a(artistUrl, False, Nothing)
+        sourceCode = Http.GetString(artistUrl, False, Nothing)
 
-        name.Summary = Http.b(HtmlSlicer.a(sourceCode, "<div id=""wikiAbstract"">", "<div class=""wikiOptions"">", False)).Trim
-        name.ImageUrl = ExtractedValue.a("http://userserve-ak.last.fm/serve/252/", name.ImageSource)
+        name.Summary = Http.GetStringWithoutEntites(HtmlSlicer.GetBetween(sourceCode, "<div id=""wikiAbstract"">", "<div class=""wikiOptions"">", False)).Trim
+        name.ImageUrl = "http://userserve-ak.last.fm/serve/252/" & name.ImageSource
         name.Tags = allNames.ToArray
         name.SimilarArtists = New List(Of String)
 
         Dim similarCount As Integer = 0
-        For Each similar In New HtmlChunker(HtmlSlicer.a(sourceCode, "<ul id=""similarArtistsImages""", False).AsString, "class=""overlay""></span></span>", "</a>")
+        For Each similar In New HtmlChunker(HtmlSlicer.After(sourceCode, "<ul id=""similarArtistsImages""", False).AsString, "class=""overlay""></span></span>", "</a>")
 
-            If similar.b("<") Then
+            If similar.Contains("<") Then
                 Continue For
             Else
                 similarCount += 1
@@ -68,7 +68,7 @@ Public Class LastFmArtistSearch
             ' chunks are walked but skipped.
             If similarCount >= 5 Then Continue For
 
-            Dim similarText As String = Http.a(similar.AsString.Trim)
+            Dim similarText As String = Http.GetStringWithoutEntites(similar.AsString.Trim)
 
             ' A name dropped here has already used one of the four slots.
             If similarText.Contains("&") Then Continue For
@@ -91,8 +91,8 @@ Public Class LastFmArtistSearch
         Public Function ParseResult(ByVal chunk As ExtractedValue, ByVal index As Integer) As ArtistResult
 
             Dim result As New ArtistResult
-            result.ArtistPath = chunk.b("<a href=""/music/", """", False)
-            result.DisplayName = Http.a(chunk.b("<strong>", "</strong>", False))
+            result.ArtistPath = chunk.GetBetween("<a href=""/music/", """", False)
+            result.DisplayName = Http.GetStringWithoutEntites(chunk.GetBetween("<strong>", "</strong>", False))
             result.Words = TextTokenizer.SplitWords(result.DisplayName)
             result.FilteredWords = result.Words.Where(AddressOf IsUsableName)
 
@@ -100,7 +100,7 @@ Public Class LastFmArtistSearch
             ' beats index 0 with three usable words, which ranks 0 + 3*2 = 6.
             result.Rank = index + result.FilteredWords.Count * 2
 
-            result.ImageSource = chunk.a("src=""http://userserve-ak.last.fm/serve/64s/", """", True)
+            result.ImageSource = chunk.Between("src=""http://userserve-ak.last.fm/serve/64s/", """", True)
             ' A first entry without an image aborts the whole search rather than being skipped.
             If index = 0 AndAlso result.ImageSource Is Nothing Then Throw New Exception
             Return result

@@ -12,13 +12,13 @@ Public Class AmazonResolver
     Public Shared Function ResolveDownloadUrl(ByVal operation As FunctionOperation(Of String), ByVal query As String) As String
         Dim mediaUrl As String
         Dim page As String
-        page = Http.DownloadString("http://www.amazon.com/s/ref=nb_ss?url=search-alias%3Ddigital-music&field-keywords=" + System.Uri.EscapeDataString(query), False, Nothing)
-        mediaUrl = "http://www.amazon.com/gp/dmusic/media" + HtmlSlicer.Between(page, "<a href=""/gp/dmusic/media", """", False)
+        page = Http.GetString("http://www.amazon.com/s/ref=nb_ss?url=search-alias%3Ddigital-music&field-keywords=" + System.Uri.EscapeDataString(query), False, Nothing)
+        mediaUrl = "http://www.amazon.com/gp/dmusic/media" + HtmlSlicer.GetBetween(page, "<a href=""/gp/dmusic/media", """", False)
         ' Checked between the two downloads, so a cancel skips the second request.
         If operation.IsCancellationRequested() Then
             Throw CancellationErrors.CanceledError
         End If
-        page = Http.DownloadString(mediaUrl, False, Nothing)
+        page = Http.GetString(mediaUrl, False, Nothing)
         Dim urlIndex As Integer = page.IndexOf("&URL=")
         Dim result = Uri.UnescapeDataString(page.Substring(urlIndex + 5))
         Return result

@@ -15,7 +15,7 @@ Public Class AppSettings
         ' The UI culture changes only when a language was stored and it differs from the current
         ' one.
         If Language IsNot Nothing AndAlso StringResources.Culture <> Language Then
-            AppHost.Instance.ChangeUICulture(Language)
+            My.Application.ChangeUICulture(Language)
         End If
     End Sub
 
@@ -120,8 +120,8 @@ Public Class AppSettings
     ''' </summary>
     Public Function MatchesInstantFix(Address As String) As Boolean
         If String.IsNullOrEmpty(Address) Then Return False
-        For Each item In InstantFixEnabledHosts
-            If Not String.IsNullOrEmpty(item) AndAlso SearchProvider.UriMatches(item, Address) Then
+        For Each entry In InstantFixEnabledHosts
+            If Not String.IsNullOrEmpty(entry) AndAlso SearchProvider.UriMatches(entry, Address) Then
                 Return True
             End If
         Next
@@ -132,8 +132,8 @@ Public Class AppSettings
     ''' Plain string equality with no URI matching, so "4shared-2" matches only that exact name.
     ''' </summary>
     Public Function ContainsInstantFix(Engine As String) As Boolean
-        For Each item In InstantFixEnabledHosts
-            If item = Engine Then Return True
+        For Each entry In InstantFixEnabledHosts
+            If entry = Engine Then Return True
         Next
         Return False
     End Function

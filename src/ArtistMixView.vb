@@ -48,7 +48,7 @@ Partial Public Class ArtistMixView
                     useTimer = True
                     Me._hasPlayed = True
                     ' Entering Playing requires _currentTrack to be set.
-                    Me.HostLabel.Text = Me._currentTrack.abb.Host.Replace("www.", String.Empty)
+                    Me.HostLabel.Text = Me._currentTrack.Source.Host.Replace("www.", String.Empty)
                     Me.OtherVersionLink.Visible = True
                 Case PlaybackState.Paused
                     Me.UserStatusLabel.Text = StringResources.ArtistSearchPaused()
@@ -135,7 +135,7 @@ Partial Public Class ArtistMixView
     ''' </summary>
     Private Sub OnArtistInfoCompleted(ByVal operation As AsyncOperationBase)
         Dim artistOperation As FunctionOperation(Of ArtistResult) = DirectCast(operation, FunctionOperation(Of ArtistResult))
-        If artistOperation.s() Then
+        If artistOperation.HasError() Then
             Dim zuneOperation As New FunctionOperation(Of ZuneArtistInfo)(Function(op) ZuneArtistSearch.FindArtist(Me._artistName))
             AddHandler zuneOperation.Completed, AddressOf Me.OnZuneInfoCompleted
             zuneOperation.StartOnCurrentContext()
@@ -175,13 +175,13 @@ Partial Public Class ArtistMixView
                         Me.CurrentState = PlaybackState.Paused
                         Me._player.controls.pause()
                         Dim newWindow As New HistoryForm()
-                        newWindow.a(Me._historyForm)
+                        newWindow.PlaceAfter(Me._historyForm)
                         newWindow.Show()
-                        newWindow.a(similarArtist, SortOrder.Unsorted)
+                        newWindow.StartSearch(similarArtist, SortOrder.Unsorted)
                         Return
                     End If
                     If e2.Button = MouseButtons.Left Then
-                        Me._historyForm.a(similarArtist, SortOrder.Unsorted)
+                        Me._historyForm.StartSearch(similarArtist, SortOrder.Unsorted)
                     End If
                 End Sub
             Me.SimilarArtistsPanel.Controls.Add(link)
@@ -197,7 +197,7 @@ Partial Public Class ArtistMixView
     Private Sub OnSearchValueChanged(ByVal value As Object)
         If TypeOf value Is LibraryCollection Then
             SyncLock Me._lock
-                For Each result As SearchResult In DirectCast(value, LibraryCollection).b()
+                For Each result As SearchResult In DirectCast(value, LibraryCollection).Items
                     If TypeOf result Is UrlSource AndAlso Not TypeOf result Is BeeMp3Source AndAlso result.HasNoQueryMatch Then
                         Me._tracks.Add(New TrackTitle(DirectCast(result, UrlSource), Me))
                     End If
@@ -247,8 +247,8 @@ Partial Public Class ArtistMixView
         ' so once a title is marked played, every copy of it from any source is excluded, not just
         ' the one track.
         Return (Not Me._triedTracks.Contains(ep)) AndAlso
-               (ep.abb.Bitrate = 0 OrElse ep.abb.Bitrate >= 120) AndAlso
-               ((ep.abb.Duration.Ticks = 0 OrElse ep.abb.Duration.TotalSeconds >= 70) AndAlso
+               (ep.Source.Bitrate = 0 OrElse ep.Source.Bitrate >= 120) AndAlso
+               ((ep.Source.Duration.Ticks = 0 OrElse ep.Source.Duration.TotalSeconds >= 70) AndAlso
                 (Not Me._playedKeys.Contains(ep.JoinedWords)) AndAlso
                 (Not ep.ContainsAnyWord(Me._artistTags)))
     End Function
@@ -274,11 +274,11 @@ Partial Public Class ArtistMixView
             score += 10 * queryWords.Count(Function(word) ep.TitleWords.Contains(word))
         End If
         score += 4 * ep.WordsScore
-        score += 0.01 * ep.abb.Relevance
-        If TypeOf ep.abb.SearchEngine Is SocBaySearch Then
+        score += 0.01 * ep.Source.Relevance
+        If TypeOf ep.Source.SearchEngine Is SocBaySearch Then
             score -= 0.4
         End If
-        If TypeOf ep.abb.SearchEngine Is ProstoPleerSearch Then
+        If TypeOf ep.Source.SearchEngine Is ProstoPleerSearch Then
             score -= 0.4
         End If
         Return New ScoredTrack(ep, score)
@@ -297,8 +297,8 @@ Partial Public Class ArtistMixView
     Private Sub StartMix()
         Me._pagingEnabled = False
         Me.NextButton.Enabled = True
-        Me._historyForm.ap().Enabled = True
-        Me._historyForm.bj()
+        Me._historyForm.StopMixCommand.Enabled = True
+        Me._historyForm.OnArtistSearchEnded()
         Me.PlayNext()
     End Sub
 
@@ -309,26 +309,26 @@ Partial Public Class ArtistMixView
             Me._urlOperation = Nothing
         End If
         Dim credits As String
-        If ep.abb.Bitrate = 0 Then
+        If ep.Source.Bitrate = 0 Then
             credits = "(Unknown)"
         Else
-            credits = ep.abb.Bitrate.ToString() & " kbps"
+            credits = ep.Source.Bitrate.ToString() & " kbps"
         End If
         Me.BitrateLabel.Text = credits
-        Me.SearchEngineLabel.Text = ep.abb.SearchEngine.DisplayName
+        Me.SearchEngineLabel.Text = ep.Source.SearchEngine.DisplayName
         Me._currentTrack = ep
         Me._lowQualitySkipped = False
         Me.DownloadButton.Visible = True
-        Me.FileNameLabel.Text = ep.abb.Name
+        Me.FileNameLabel.Text = ep.Source.Name
         ' Recorded before the URL lookup, so a failed or retried lookup never selects the same
         ' track again.
         Me._triedTracks.Add(ep)
-        If ep.abb.HasNoResolver() Then
-            Me.StartPlayback(ep, ep.abb.ResolveUrl())
+        If ep.Source.HasNoResolver() Then
+            Me.StartPlayback(ep, ep.Source.ResolveUrl())
         Else
-            Me.UrlLabel.Text = ep.abb.Host & " (retrieving full url)"
+            Me.UrlLabel.Text = ep.Source.Host & " (retrieving full url)"
             Me.CurrentState = PlaybackState.ResolvingUrl
-            Me._urlOperation = New FunctionOperation(Of String)(Function(op) ep.abb.ResolveUrl())
+            Me._urlOperation = New FunctionOperation(Of String)(Function(op) ep.Source.ResolveUrl())
             ' The lambda captures ep, so the result always plays the track it was fetched for.
             AddHandler Me._urlOperation.Completed, Sub(op) Me.OnUrlResolved(op, ep)
             Me._urlOperation.StartOnCurrentContext()
@@ -338,7 +338,7 @@ Partial Public Class ArtistMixView
     Private Sub StartPlayback(ByVal ep As TrackTitle, ByVal url As String)
         Me.UrlLabel.Text = url
         Me.CurrentState = PlaybackState.Starting
-        Me._player.URL = StreamingProxy.ResolveStreamUrl(Me.Name, ep.abb.ResolveUrl())
+        Me._player.URL = StreamingProxy.ResolveStreamUrl(Me.Name, ep.Source.ResolveUrl())
         Me._player.controls.play()
     End Sub
 
@@ -347,7 +347,7 @@ Partial Public Class ArtistMixView
         If prVar.IsFailed() Then
             Return
         End If
-        If prVar.s() Then
+        If prVar.HasError() Then
             Me.TryAnotherVersion()
         End If
         ' Only a succeeded lookup starts playback. A failed one leaves the view waiting.
@@ -361,13 +361,13 @@ Partial Public Class ArtistMixView
             Return
         End If
         Me._pagingEnabled = False
-        Me._historyForm.bj()
-        If session.s() Then
-            Throw session.p()
+        Me._historyForm.OnArtistSearchEnded()
+        If session.HasError() Then
+            Throw session.GetError()
         End If
         If session.AllCompleted() Then
             Me.UserStatusLabel.Text = String.Empty
-            Bootstrap.Context.akj.a(StringResources.AllErrors(), Me)
+            Bootstrap.Context.AnonymousReportingManager.ShowMessageReport(StringResources.AllErrors(), Me)
             Return
         End If
         ' Starts the mix only if the early start above did not already leave the Searching state.
@@ -393,7 +393,7 @@ Partial Public Class ArtistMixView
         If Me._urlOperation IsNot Nothing Then
             Me._urlOperation.Cancel()
         End If
-        Me._historyForm.ap().Enabled = False
+        Me._historyForm.StopMixCommand.Enabled = False
         If Me._player IsNot Nothing Then
             Me._player.controls.stop()
             Me._player.close()
@@ -582,7 +582,7 @@ Partial Public Class ArtistMixView
     End Sub
 
     Private Sub AddHistoryItem(ByVal ep As TrackTitle)
-        Dim podcastname As New ToolStripMenuItem(ep.abb.Name)
+        Dim podcastname As New ToolStripMenuItem(ep.Source.Name)
         Dim downloaditem As New ToolStripMenuItem(StringResources.ContextPlay())
         downloaditem.Font = New System.Drawing.Font(downloaditem.Font, FontStyle.Bold)
         AddHandler downloaditem.Click,
@@ -605,7 +605,7 @@ Partial Public Class ArtistMixView
         AddHandler artistnameitem.Click,
             Sub(sender As Object, e2 As EventArgs)
                 Me._historyDownloadCount += 1
-                ep.abb.Download(Me)
+                ep.Source.Download(Me)
             End Sub
 
         podcastname.DropDownItems.Add(downloaditem)
@@ -620,7 +620,7 @@ Partial Public Class ArtistMixView
 
     Private Sub DownloadButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DownloadButton.Click
         Me._downloadCount += 1
-        Me._currentTrack.abb.Download(Me)
+        Me._currentTrack.Source.Download(Me)
     End Sub
 
     Private Sub VolumeTrackBar_Scroll(ByVal sender As Object, ByVal e As System.EventArgs) Handles VolumeTrackBar.Scroll
@@ -696,7 +696,7 @@ Partial Public Class ArtistMixView
     End Sub
 
     Private Sub ShowFeedback(ByVal sender As Object, ByVal e As EventArgs)
-        Bootstrap.Context.a(Me, ErrorDialogKind.a, Nothing)
+        Bootstrap.Context.ShowFeedbackDialog(Me, ErrorDialogKind.Comment, Nothing)
     End Sub
 
     Private Enum PlaybackState As Integer

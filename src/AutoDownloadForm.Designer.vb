@@ -96,7 +96,7 @@ Partial Class AutoDownloadForm
         '
         resources.ApplyResources(Me.ChangeFolderLink, "lnkChangeFolder")
         Me.ChangeFolderLink.ActiveLinkColor = System.Drawing.Color.FromArgb(CType(CType(51, Byte), Integer), CType(CType(153, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.ChangeFolderLink.a(False)
+        Me.ChangeFolderLink.UnderlineOnHover = False
         Me.ChangeFolderLink.LinkColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(102, Byte), Integer), CType(CType(204, Byte), Integer))
         Me.ChangeFolderLink.Name = "lnkChangeFolder"
         Me.ChangeFolderLink.TabStop = True
@@ -137,11 +137,11 @@ Partial Class AutoDownloadForm
         'DidYouMeanPanel
         '
         resources.ApplyResources(Me.DidYouMeanPanel, "panelDidYouMean")
-        Me.DidYouMeanPanel.a(CType(Nothing, System.Windows.Forms.Button))
-        Me.DidYouMeanPanel.a(0)
-        Me.DidYouMeanPanel.a(CType(Nothing, String))
+        Me.DidYouMeanPanel.AttachedButton = Nothing
+        Me.DidYouMeanPanel.SelectedIndex = 0
+        Me.DidYouMeanPanel.HeaderText = Nothing
         Me.DidYouMeanPanel.Name = "panelDidYouMean"
-        Me.DidYouMeanPanel.a(CType(Nothing, PlaceholderTextBox))
+        Me.DidYouMeanPanel.AttachedTextBox = Nothing
         '
         'SearchButton
         '
@@ -282,7 +282,7 @@ Partial Class AutoDownloadForm
         '
         resources.ApplyResources(Me.OpenFolderLink, "lnkOpenFolder")
         Me.OpenFolderLink.ActiveLinkColor = System.Drawing.Color.FromArgb(CType(CType(51, Byte), Integer), CType(CType(153, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.OpenFolderLink.a(False)
+        Me.OpenFolderLink.UnderlineOnHover = False
         Me.OpenFolderLink.LinkColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(102, Byte), Integer), CType(CType(204, Byte), Integer))
         Me.OpenFolderLink.Name = "lnkOpenFolder"
         Me.OpenFolderLink.TabStop = True
@@ -291,7 +291,7 @@ Partial Class AutoDownloadForm
         '
         resources.ApplyResources(Me.OtherVersionLink, "lnkOtherVersion")
         Me.OtherVersionLink.ActiveLinkColor = System.Drawing.Color.FromArgb(CType(CType(51, Byte), Integer), CType(CType(153, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.OtherVersionLink.a(False)
+        Me.OtherVersionLink.UnderlineOnHover = False
         Me.OtherVersionLink.LinkColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(102, Byte), Integer), CType(CType(204, Byte), Integer))
         Me.OtherVersionLink.Name = "lnkOtherVersion"
         Me.OtherVersionLink.TabStop = True
@@ -311,7 +311,7 @@ Partial Class AutoDownloadForm
         '
         resources.ApplyResources(Me.FullSearchLink, "lnkFullSearch")
         Me.FullSearchLink.ActiveLinkColor = System.Drawing.Color.FromArgb(CType(CType(51, Byte), Integer), CType(CType(153, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.FullSearchLink.a(False)
+        Me.FullSearchLink.UnderlineOnHover = False
         Me.FullSearchLink.LinkColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(102, Byte), Integer), CType(CType(204, Byte), Integer))
         Me.FullSearchLink.Name = "lnkFullSearch"
         Me.FullSearchLink.TabStop = True
@@ -320,7 +320,7 @@ Partial Class AutoDownloadForm
         '
         resources.ApplyResources(Me.OtherSearchLink, "lnkOtherSearch")
         Me.OtherSearchLink.ActiveLinkColor = System.Drawing.Color.FromArgb(CType(CType(51, Byte), Integer), CType(CType(153, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.OtherSearchLink.a(False)
+        Me.OtherSearchLink.UnderlineOnHover = False
         Me.OtherSearchLink.LinkColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(102, Byte), Integer), CType(CType(204, Byte), Integer))
         Me.OtherSearchLink.Name = "lnkOtherSearch"
         Me.OtherSearchLink.TabStop = True

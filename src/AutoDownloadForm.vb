@@ -60,11 +60,11 @@ Public Class AutoDownloadForm
     <DebuggerStepThrough()>
     Protected Overrides Sub DefWndProc(ByRef msg As Message)
         If msg.Msg = 161 AndAlso Me.DidYouMeanPanel IsNot Nothing Then
-            Me.DidYouMeanPanel.h()
+            Me.DidYouMeanPanel.CloseItems()
         End If
         If CLng(msg.WParam) = 513 OrElse CLng(msg.WParam) = 516 Then
             If Me.DidYouMeanPanel IsNot Nothing Then
-                Me.DidYouMeanPanel.b(CInt(msg.LParam))
+                Me.DidYouMeanPanel.OnParentMouseDown(CInt(msg.LParam))
             End If
         End If
         MyBase.DefWndProc(msg)
@@ -84,11 +84,11 @@ Public Class AutoDownloadForm
             Dim download As DownloadItem2 = Me.currentDownloadInfo
             If download IsNot Nothing Then
                 Dim operation As FileDownloader = download.DownloadOperation
-                If operation IsNot Nothing AndAlso operation.k() Then
+                If operation IsNot Nothing AndAlso operation.GetEnabled() Then
                     Try
                         ' The title shows at most 99%, so 100% appears only once the download has
                         ' completed. An overflow in the conversion leaves the title unchanged.
-                        Me.Text = Math.Min(99, CInt(operation.m() * 100.0F)).ToString() & "% " & Me.originalTitle
+                        Me.Text = Math.Min(99, CInt(operation.GetProgress() * 100.0F)).ToString() & "% " & Me.originalTitle
                     Catch ex As ArithmeticException
                     End Try
                     Return
@@ -109,8 +109,8 @@ Public Class AutoDownloadForm
         Me.Height = Me.MinimumSize.Height
 
         ' Progress goes either to the taskbar object or to the window title, never both.
-        If ProgressReporter.a() Then
-            Me.mainTaskbar = ShellTaskbar.c()
+        If ProgressReporter.IsTaskbarSupported() Then
+            Me.mainTaskbar = ShellTaskbar.Instance
         Else
             AddHandler Deactivate, AddressOf Me.AutoDownloadForm_Deactivate
             AddHandler Activated, AddressOf Me.AutoDownloadForm_Activated
@@ -128,12 +128,12 @@ Public Class AutoDownloadForm
         Me.InputPanel.Visible = True
         Me.SearchBox.SetPlaceholder(StringResources.SearchBoxDefaultText)
 
-        Me.DidYouMeanPanel.a(Me.SearchBox)
-        Me.DidYouMeanPanel.a(Me.SearchButton)
-        Me.DidYouMeanPanel.d().Add(StringResources.SearchDropdownAutomatic)
-        Me.DidYouMeanPanel.o()
+        Me.DidYouMeanPanel.AttachedTextBox = Me.SearchBox
+        Me.DidYouMeanPanel.AttachedButton = Me.SearchButton
+        Me.DidYouMeanPanel.Items.Add(StringResources.SearchDropdownAutomatic)
+        Me.DidYouMeanPanel.ShowItems()
         Me.SearchBox.Font = Me.Font
-        Me.DidYouMeanPanel.b(AddressOf Me.DidYouMeanPanel_ItemSelected)
+        AddHandler Me.DidYouMeanPanel.ItemSelected, AddressOf Me.DidYouMeanPanel_ItemSelected
         Me.StartPosition = FormStartPosition.CenterScreen
     End Sub
 
@@ -208,14 +208,14 @@ Public Class AutoDownloadForm
         If search.IsFailed Then
             Return
         End If
-        If search.s() Then
-            Throw search.p()
+        If search.HasError() Then
+            Throw search.GetError()
         End If
         If Me.waitingForResults Then
             Me.TryStartDownload()
         End If
         If search.AllCompleted Then
-            Bootstrap.Context.akj.a(StringResources.AllErrors, Me)
+            Bootstrap.Context.AnonymousReportingManager.ShowMessageReport(StringResources.AllErrors, Me)
             Me.Finish()
             Return
         End If
@@ -228,7 +228,7 @@ Public Class AutoDownloadForm
     Private Sub OnSearchValueChanged(ByVal value As Object)
         If TypeOf value Is LibraryCollection Then
             SyncLock Me.searchResults
-                For Each result As SearchResult In DirectCast(value, LibraryCollection).b()
+                For Each result As SearchResult In DirectCast(value, LibraryCollection).Items
                     If TypeOf result Is UrlSource AndAlso result.HasNoQueryMatch Then
                         Me.searchResults.Add(DirectCast(result, UrlSource))
                     End If
@@ -266,8 +266,8 @@ Public Class AutoDownloadForm
                 Me.ProgressBar.Value = 0
                 Me.ProgressBar.Style = ProgressBarStyle.Continuous
                 If Me.mainTaskbar IsNot Nothing Then
-                    Me.mainTaskbar.a(1, 1, Me.Handle)
-                    Me.mainTaskbar.a(dp.e, Me.Handle)
+                    Me.mainTaskbar.SetProgressValue(1, 1, Me.Handle)
+                    Me.mainTaskbar.SetProgressState(TaskbarProgressState.NoProgress, Me.Handle)
                 End If
                 Me.OtherVersionLink.Visible = False
             Else
@@ -294,8 +294,8 @@ Public Class AutoDownloadForm
 
         Me.currentDownloadInfo = New DownloadItem2(source, Me.triedUrls)
         Me.currentDownloads.Add(Me.currentDownloadInfo)
-        Me.currentDownloadInfo.SubscribeCompleted(AddressOf Me.CurrentDownload_Completed)
-        Me.currentDownloadInfo.SubscribeStarted(AddressOf Me.CurrentDownload_Started)
+        AddHandler Me.currentDownloadInfo.Completed, AddressOf Me.CurrentDownload_Completed
+        AddHandler Me.currentDownloadInfo.Started, AddressOf Me.CurrentDownload_Started
         ' Only the first download becomes the displayed one; later ones show only when picked in
         ' the list.
         If Me.displayedDownload Is Nothing Then
@@ -353,7 +353,7 @@ Public Class AutoDownloadForm
     Private Sub SetMarquee()
         Me.ProgressBar.Style = ProgressBarStyle.Marquee
         If Me.mainTaskbar IsNot Nothing Then
-            Me.mainTaskbar.a(dp.b, Me.Handle)
+            Me.mainTaskbar.SetProgressState(TaskbarProgressState.Indeterminate, Me.Handle)
         End If
     End Sub
 
@@ -363,7 +363,7 @@ Public Class AutoDownloadForm
         End If
 
         If Me.displayedDownload.Status = DownloadItem2.DownloadStatus.Downloading Then
-            Me.TransferRateEdit.Text = Global.b.a(CLng(rawTransferRate), "0", Global.b.hs.b) & " / sec"
+            Me.TransferRateEdit.Text = ByteSize.Format(CLng(rawTransferRate), "0", ByteSize.Unit.Auto) & " / sec"
         End If
     End Sub
 
@@ -373,7 +373,7 @@ Public Class AutoDownloadForm
         ' Example: 0.5 with Maximum 100 gives 50, and the taskbar gets 128 of 256.
         Me.ProgressBar.Value = CInt(rawPercentDone * Me.ProgressBar.Maximum)
         If Me.mainTaskbar IsNot Nothing Then
-            Me.mainTaskbar.a(CInt(rawPercentDone * 256.0F), 256, Me.Handle)
+            Me.mainTaskbar.SetProgressValue(CInt(rawPercentDone * 256.0F), 256, Me.Handle)
         Else
             Me.UpdateTitle()
         End If
@@ -387,7 +387,7 @@ Public Class AutoDownloadForm
         If enabled Then
             Me.ProgressBar.Style = ProgressBarStyle.Continuous
             If Me.mainTaskbar IsNot Nothing Then
-                Me.mainTaskbar.a(dp.c)
+                Me.mainTaskbar.SetProgressState(TaskbarProgressState.Normal)
             End If
         ElseIf Not Me.searchExhausted Then
             Me.SetMarquee()
@@ -399,7 +399,7 @@ Public Class AutoDownloadForm
             Return
         End If
 
-        If operation.s() Then
+        If operation.HasError() Then
             Me.DownloadList.Items.Remove(Me.currentDownloadInfo.Item)
             Me.currentDownloadInfo = Nothing
             Me.DownloadNextBestResult()
@@ -412,7 +412,7 @@ Public Class AutoDownloadForm
             Me.CancelButton.Text = StringResources.AutoDownloadClose
 
             Me.SetStatus(StringResources.DownloadFinished, True)
-            AppHost.e().Audio.PlaySystemSound(System.Media.SystemSounds.Asterisk)
+            My.Computer.Audio.PlaySystemSound(System.Media.SystemSounds.Asterisk)
             Me.UpdateFileInfo()
             ' Clearing this lets the close timer start and stops progress updates from touching
             ' the bar.
@@ -481,7 +481,7 @@ Public Class AutoDownloadForm
 
         ' A size of -1 means unknown and keeps the "not available" text.
         If Me.displayedDownload.Size <> -1 Then
-            Me.SizeEdit.Text = Global.b.a(Me.displayedDownload.Size, Nothing, Global.b.hs.b)
+            Me.SizeEdit.Text = ByteSize.Format(Me.displayedDownload.Size, Nothing, ByteSize.Unit.Auto)
         End If
         Me.FileInfoGroup.Text = Me.displayedDownload.Name
         Me.FileInfoGroup.Text = Me.displayedDownload.Name
@@ -493,17 +493,17 @@ Public Class AutoDownloadForm
         Me.HostEdit.Text = Me.displayedDownload.Song.Host
 
         thisInfo = Me.displayedDownload.Mp3Info
-        If thisInfo.i Then
+        If thisInfo.IsParsed Then
             ' A bitrate below 110 kbps or a duration below 50 seconds is shown in red. Example: a
             ' duration of 215 seconds is shown as 00:03:35.
-            If thisInfo.anw < 110 Then
+            If thisInfo.Bitrate < 110 Then
                 Me.BitrateEdit.ForeColor = Color.Red
             End If
-            If thisInfo.aoa < 50 Then
+            If thisInfo.Duration < 50 Then
                 Me.DurationEdit.ForeColor = Color.Red
             End If
-            Me.BitrateEdit.Text = thisInfo.anw.ToString() & " kbps"
-            Me.DurationEdit.Text = (New TimeSpan(0, 0, thisInfo.aoa)).ToString()
+            Me.BitrateEdit.Text = thisInfo.Bitrate.ToString() & " kbps"
+            Me.DurationEdit.Text = (New TimeSpan(0, 0, thisInfo.Duration)).ToString()
         End If
     End Sub
 
@@ -557,7 +557,7 @@ Public Class AutoDownloadForm
         If Me.fileSearch IsNot Nothing Then
 
             ' Stop searching
-            DirectCast(Me.fileSearch, AsyncOperationBase).f()
+            DirectCast(Me.fileSearch, AsyncOperationBase).Cancel()
 
             ' Finish runs from several paths, including FormClosing after Close, so stats are
             ' logged once per form. A form that never searched logs nothing.
@@ -592,7 +592,7 @@ Public Class AutoDownloadForm
         End If
 
         Me.mainForm.Activate()
-        Me.mainForm.a(Me.searchText, SortOrder.Ascending)
+        Me.mainForm.StartSearch(Me.searchText, SortOrder.Ascending)
 
         Me.Close()
     End Sub
@@ -682,8 +682,8 @@ Public Class AutoDownloadForm
     Private Sub ChangeFolderLink_LinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs) Handles ChangeFolderLink.LinkClicked
         ' Setting this hides the link on later searches.
         Bootstrap.Settings.UserKnowsHowToChangeDefaultFolder = True
-        AppHost.b().h().ai().SelectedTab = AppHost.b().h().l()
-        AppHost.b().h().ShowDialog(Me)
+        My.Forms.SettingsForm.SettingsTabControl.SelectedTab = My.Forms.SettingsForm.DownloadsTab
+        My.Forms.SettingsForm.ShowDialog(Me)
     End Sub
 
     Private Sub OpenFolderLink_LinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs) Handles OpenFolderLink.LinkClicked
@@ -692,7 +692,7 @@ Public Class AutoDownloadForm
         If Me.displayedDownload.Status = DownloadItem2.DownloadStatus.Ready AndAlso Not Me.displayedDownload.Deleted Then
             ShellLauncher.SelectFileInExplorer(Me.displayedDownload.ActualPath)
         Else
-            ShellLauncher.StartProcess(Bootstrap.Settings.e())
+            ShellLauncher.StartProcess(Bootstrap.Settings.DownloadsFolder)
         End If
     End Sub
 
@@ -770,10 +770,10 @@ Public Class AutoDownloadForm
         ' The list grows by 18 pixels per item up to four rows: 1 item gives 23, 4 or more give
         ' 77.
         Me.DownloadList.Height = 5 + Math.Min(Me.DownloadList.Items.Count, 4) * 18
-        operation.AddProgressChanged(AddressOf Me.UpdateProgress)
-        operation.AddEnabledChanged(AddressOf Me.OnEnabledChanged)
+        AddHandler operation.ProgressChanged, AddressOf Me.UpdateProgress
+        AddHandler operation.EnabledChanged, AddressOf Me.OnEnabledChanged
         operation.AddCompleted(AddressOf Me.OnDownloadCompleted)
-        operation.AddSpeedChanged(AddressOf Me.UpdateTransferRate)
+        AddHandler operation.SpeedChanged, AddressOf Me.UpdateTransferRate
     End Sub
 
 #Region "Embedded Classes"

@@ -52,13 +52,14 @@ Module Bootstrap
         ' The resource text stores line breaks as a literal backslash-n, so they become CRLF
         ' before the engine name is formatted in. Choosing OK starts an update check owned by the
         ' given window.
-        If MessageBox.Show(String.Format(StringResources.UnsupportedSearchEngineCheckUpdate.Replace("\n", vbCrLf), engineName), Context.Title, MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) = DialogResult.OK Then
-            Context.Updater.CheckNow(owner)
+        If MessageBox.Show(String.Format(StringResources.UnsupportedSearchEngineCheckUpdate.Replace("\n", vbCrLf), engineName), Context.ApplicationName, MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) = DialogResult.OK Then
+            Context.UpdateManager.CheckForUpdates(owner)
         End If
     End Sub
 
     Friend Sub InitializeSettings()
         _settings = New AppSettings()
+        _context = New ApplicationInfo()
     End Sub
 
     Private Function CreateUninstallReasons() As UninstallReasonList
@@ -76,7 +77,7 @@ Module Bootstrap
 
     Public ReadOnly Property LogFilePath As String
         Get
-            Return Settings.SettingsFolder & "\Garbefen.log"
+            Return Settings.UserLocalAppData & "\Garbefen.log"
         End Get
     End Property
 
@@ -149,13 +150,13 @@ Module Bootstrap
 
         ' While the host is refreshing, the timer stays stopped, so the startup stat, update
         ' check, upload and jump list refresh are skipped for this run.
-        If AppHost.Instance.IsRefreshing Then
+        If My.Application.IsRefreshing Then
             Return
         End If
 
         LogStat("Started", Context.GetWindowsVersion().ToString())
 
-        Context.Updater.Start()
+        Context.UpdateManager.CheckAutomatically()
 
         ' A 2-second System.Timers.Timer with AutoReset False fires OnTimeEvent once, on a
         ' thread-pool thread rather than the UI thread.
@@ -356,7 +357,7 @@ Module Bootstrap
 
     Private ReadOnly Property StatsQueueFolder As String
         Get
-            Return (Settings.SettingsFolder & "\StatsQueue")
+            Return (Settings.UserLocalAppData & "\StatsQueue")
         End Get
     End Property
 
@@ -369,7 +370,7 @@ Module Bootstrap
             ' writes the one-time preference stats. The flag is set even if opening fails, so
             ' later calls return at the null check.
             If Not statLockInit Then
-                statsFilePath = Path.Combine(Settings.SettingsFolder, "Stats.dat")
+                statsFilePath = Path.Combine(Settings.UserLocalAppData, "Stats.dat")
 
                 Try
                     Dim f As New FileInfo(statsFilePath)
@@ -424,9 +425,9 @@ Module Bootstrap
             ' Throws when a listed type lacks EngineAttribute.
             Dim attribs As EngineAttribute = DirectCast(engine.GetCustomAttributes(GetType(EngineAttribute), False)(0), EngineAttribute)
 
-            engines.Append(attribs.Name)
+            engines.Append(attribs.EngineId)
             engines.Append("=")
-            engines.Append(IsEngineEnabled(attribs.Name))
+            engines.Append(IsEngineEnabled(attribs.EngineId))
             engines.Append(";")
         Next
         LogStat("EnginesPreferences", engines.ToString())

@@ -49,7 +49,7 @@ Public Class DownloadItem2
     End Property
 
     Public Function IsValidMp3() As Boolean
-        If mp3Data Is Nothing OrElse mp3Data.anw >= 95 Then Return False
+        If mp3Data Is Nothing OrElse mp3Data.Bitrate >= 95 Then Return False
         Return True
     End Function
 
@@ -72,7 +72,7 @@ Public Class DownloadItem2
                 filePath = hiddenPath
                 Bootstrap.RefreshJumpList()
             Else
-                Dim targetPath As String = SaveDialogHelper.GetUniqueFilePath(Bootstrap.Settings.e, songName, ".mp3")
+                Dim targetPath As String = SaveDialogHelper.GetUniqueFilePath(Bootstrap.Settings.DownloadsFolder, songName, ".mp3")
                 IO.File.Move(filePath, targetPath)
                 FileHelpers.SetHidden(targetPath, False)
                 filePath = targetPath
@@ -90,7 +90,7 @@ Public Class DownloadItem2
             Const separator As String = "|"
             ' Fields are joined with a bar in a fixed order. Before a download exists, the URL is
             ' empty, the speed is 0 and the length is 0.
-            Return String.Join(separator, CStr(Deleted), CStr(Status), CStr(Mp3Info.anw), CStr(Mp3Info.aoa), Name, Song.SearchEngine.InternalName, _
+            Return String.Join(separator, CStr(Deleted), CStr(Status), CStr(Mp3Info.Bitrate), CStr(Mp3Info.Duration), Name, Song.SearchEngine.InternalName, _
                 If(downloader Is Nothing, Nothing, downloader.GetUrl()), _
                 CStr(If(downloader Is Nothing, 0.0F, downloader.GetSpeed())), _
                 CStr(If(downloader Is Nothing, 0L, downloader.GetTotalLength())))
@@ -134,12 +134,12 @@ Public Class DownloadItem2
 
     Private Sub BeginDownload()
         Me.Status = DownloadStatus.Downloading
-        Bootstrap.Settings.d()
+        Bootstrap.Settings.EnsureDownloadsFolder()
 
-        downloader = New FileDownloader(StreamingProxy.ResolveStreamUrl(Me.Song.Name, Me.Song.ResolveUrl()), FileHelpers.CreateTempPath(Bootstrap.Settings.e()))
+        downloader = New FileDownloader(StreamingProxy.ResolveStreamUrl(Me.Song.Name, Me.Song.ResolveUrl()), FileHelpers.CreateTempPath(Bootstrap.Settings.DownloadsFolder))
         downloader.SetTotalLength(Me.Song.FileSize)
         downloader.SetExpectedSize(100000)
-        downloader.AddDataReceived(AddressOf BufferData)
+        AddHandler downloader.DataReceived, AddressOf BufferData
 
         downloader.AddCompleted(AddressOf OnDownloadFinished)
 
@@ -151,7 +151,7 @@ Public Class DownloadItem2
     End Sub
 
     Private Sub BufferData(ByVal data() As Byte, ByVal count As Integer)
-        If mp3Data.i Then Exit Sub
+        If mp3Data.IsParsed Then Exit Sub
         ' Bytes collect in the buffer across calls. Example: with 16000 of 16640 bytes held, a
         ' 1000-byte chunk copies 640, and the other 360 start the next fill.
         Dim freeSpace As Integer = headerBuffer.Length - bufferLength
@@ -163,11 +163,11 @@ Public Class DownloadItem2
             ' tried again with the next block.
             If downloader.GetTotalLength() <> -1 Then
                 Try
-                    mp3Data.a(headerBuffer, 16384, CInt(downloader.GetTotalLength()))
+                    mp3Data.Parse(headerBuffer, 16384, CInt(downloader.GetTotalLength()))
                 Catch ex As Exception
                 End Try
-                If mp3Data.i Then
-                    downloader.RemoveDataReceived(AddressOf BufferData)
+                If mp3Data.IsParsed Then
+                    RemoveHandler downloader.DataReceived, AddressOf BufferData
                     ' Send blocks this callback until the Completed handlers have run on the
                     ' captured context.
                     syncContext.Send(Sub() RaiseEvent Completed(), Nothing)
@@ -186,8 +186,8 @@ Public Class DownloadItem2
     Private syncContext As System.Threading.SynchronizationContext
 
     Public Sub Cancel()
-        If downloader IsNot Nothing Then downloader.f()
-        If urlOperation IsNot Nothing Then urlOperation.f()
+        If downloader IsNot Nothing Then downloader.Cancel()
+        If urlOperation IsNot Nothing Then urlOperation.Cancel()
 
         ' Only an active resolve or download becomes Cancelled; any other status is kept.
         If Me.Status = DownloadStatus.Downloading OrElse Me.Status = DownloadStatus.ResolvingUrl Then Me.Status = DownloadStatus.Cancelled
@@ -223,7 +223,7 @@ Public Class DownloadItem2
 
     Private Sub OnUrlResolved(ByVal operation As FunctionOperation(Of String))
         If operation.IsFailed() Then Exit Sub
-        If operation.s() Then
+        If operation.HasError() Then
             Status = DownloadStatus.UrlFailed
             RaiseEvent StatusChanged()
         End If
@@ -249,7 +249,7 @@ Public Class DownloadItem2
     ''' </summary>
     Public ReadOnly Property Size() As Long
         Get
-            If mp3Data.i Then Return mp3Data.anx
+            If mp3Data.IsParsed Then Return mp3Data.Size
             If downloader Is Nothing Then Return -1
             Return downloader.GetTotalLength()
         End Get
@@ -267,7 +267,7 @@ Public Class DownloadItem2
 
         If operation.IsFailed() Then Exit Sub
 
-        If operation.s() Then
+        If operation.HasError() Then
             Item.ForeColor = System.Drawing.Color.Red
             Status = DownloadStatus.Failed
             RaiseEvent StatusChanged()

@@ -29,7 +29,7 @@ Public Class FileDownloader
     Public Event SpeedChanged As DownloadSpeedHandler
 
     Public Sub New(url As String, filePath As String)
-        qp = AddressOf Run
+        DoWorkAction = AddressOf Run
         _url = url
         _filePath = filePath
     End Sub

@@ -9,18 +9,18 @@ Public Class FourSharedEngine
 
     Protected Overrides Sub Search()
         ' Each chunk is one result row.
-        Dim chunks = Http.DownloadChunks("http://search.4shared.com/q/1/" + System.Uri.EscapeDataString(Me.Query), "<tr valign=""top"" >", False, Nothing)
+        Dim chunks = Http.GetChunks("http://search.4shared.com/q/1/" + System.Uri.EscapeDataString(Me.Query), "<tr valign=""top"" >", False, Nothing)
         For Each chunk As ExtractedValue In chunks
-            Dim title = chunk.TextBetween("    title=""", """", False)
+            Dim title = chunk.GetBetween("    title=""", """", False)
             If Not title.EndsWith(".mp3", StringComparison.InvariantCultureIgnoreCase) Then
                 Continue For
             End If
             ' The link is found by its "http" prefix, which the slice drops, so the prefix is
             ' added back.
-            Dim entry = New StreamingUrlEntry(String.Format("http{0}", chunk.TextBetween("<a href=""http", """", False)), AddressOf ResolveFileUrl)
+            Dim entry = New StreamingUrlEntry(String.Format("http{0}", chunk.GetBetween("<a href=""http", """", False)), AddressOf ResolveFileUrl)
             entry.Name = title
-            entry.SetSubTitle(SearchProvider.ExtractText(chunk, "<div class=""fsize"">", "</div>", True))
-            Me.AddResult(entry, False)
+            entry.SetSubTitle(SearchProvider.ExtractBetween(chunk, "<div class=""fsize"">", "</div>", True))
+            Me.Add(entry, False)
         Next
     End Sub
 
@@ -34,9 +34,9 @@ Public Class FourSharedEngine
         Dim str As String
         Dim responseText, getUrl As String
 
-        str = HtmlSlicer.Between(page, "flvLink = '", "'", True)
+        str = HtmlSlicer.GetBetween(page, "flvLink = '", "'", True)
         If Not str Is Nothing Then Return str
-        str = HtmlSlicer.Between(page, "<meta property=""og:audio"" content=""", """", True)
+        str = HtmlSlicer.GetBetween(page, "<meta property=""og:audio"" content=""", """", True)
         If Not str Is Nothing Then Return str
 
         ' Direct links on the page win. Otherwise the /get/ page address is built from the file
@@ -52,12 +52,12 @@ Public Class FourSharedEngine
             Dim link = HtmlSlicer.After(responseText, "divDLStart'>", True)
             If link IsNot Nothing Then link = link.Between("href='", "'", False)
             If link Is Nothing Then link = HtmlSlicer.BetweenValue(responseText, "var dl = '", "';", True)
-            Dim delay = SearchProvider.ExtractDuration(New ExtractedValue(responseText), "downloadDelayTimeSec'>", "<")
+            Dim delay = SearchProvider.ExtractLength(New ExtractedValue(responseText), "downloadDelayTimeSec'>", "<")
 
             If link IsNot Nothing Then
                 If delay.Ticks = 0 Then Throw New InvalidDataException("downloadDelayTimeSec not found for 4Shared link")
                 ' The wait in seconds is appended to the URL as timeout.
-                Return ExtractedValue.Append(link, "?timeout=") + delay.TotalSeconds.ToString()
+                Return link & "?timeout=" + delay.TotalSeconds.ToString()
             End If
         Next
         ' After three misses, the last response is attached for diagnosis.

@@ -131,8 +131,8 @@ Public Class FullAlbumForm
         ProgressDialog.ShowProgress(StringResources.RetrievingFullUrl(), operation, Me)
 
         ' If the operation neither failed nor succeeded, nothing is reported or opened.
-        If operation.IsFailed() Then
-            Bootstrap.Context.Errors.ReportError(StringResources.GetSongFullUrlError(), operation.GetError(), Me)
+        If operation.HasError() Then
+            Bootstrap.Context.AnonymousReportingManager.ReportError(StringResources.GetSongFullUrlError(), operation.GetError(), Me)
         ElseIf operation.IsSucceeded() Then
             Bootstrap.LogStat("AlbumDownload", currentAlbum.Id, operation.GetResult())
             ShellLauncher.OpenInBrowser(operation.GetResult())

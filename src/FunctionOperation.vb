@@ -14,7 +14,7 @@ Public Class FunctionOperation(Of T0)
     Public Sub New(compute As Func(Of FunctionOperation(Of T0), T0))
         ' The function receives this instance, so it can check cancellation or raise values while
         ' it computes.
-        qp = Sub() RunCompute(compute)
+        DoWorkAction = Sub() RunCompute(compute)
     End Sub
 
     Private Sub RunCompute(compute As Func(Of FunctionOperation(Of T0), T0))
@@ -32,7 +32,7 @@ Public Class FunctionOperation(Of T0)
         Return Result
     End Function
 
-    Private Function GetBoxedResult() As T0 Implements IResultBox(Of T0).a
+    Private Function GetBoxedResult() As T0 Implements IResultBox(Of T0).GetResult
         Return GetResult()
     End Function
 End Class

@@ -10,7 +10,7 @@ Public Class GoEarSearch
     Protected Overrides Sub Search()
 
         Dim s As String = Http.GetString("http://www.goear.com/search/" & Uri.EscapeDataString(Me.Query) & "/", True, Nothing)
-        For Each song In HtmlSlicer.DivideSearchResults(HtmlSlicer.GetSection(s, "<ol id=""results"">", "</ol>", False), "<li")
+        For Each song In New HtmlChunker(HtmlSlicer.GetBetween(s, "<ol id=""results"">", "</ol>", False), "<li")
 
             ' The pagination entry is not a song.
             If song.Contains("Next >></font>") Then Continue For
@@ -45,10 +45,10 @@ Public Class GoEarSearch
     Private Function GetSongUrl(ByVal url As String, ByVal TrialNumber As Integer) As String
         Try
             Dim songID As String = HtmlSlicer.GetBetween(url, "listen/", "/", False)
-            Return HtmlSlicer.GetBetween(Http.DownloadString("http://www.goear.com/tracker758.php?f=" & songID, True, Nothing), "path=""", """", False)
+            Return HtmlSlicer.GetBetween(Http.GetString("http://www.goear.com/tracker758.php?f=" & songID, True, Nothing), "path=""", """", False)
 
         Catch ex1 As Exception
-            Throw ExceptionFactory.SetData(ex1, "TrialNumber: " & TrialNumber)
+            Throw ExceptionFactory.WithData(ex1, "TrialNumber: " & TrialNumber)
         End Try
 
     End Function

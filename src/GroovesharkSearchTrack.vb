@@ -1,7 +1,7 @@
 Public Class GroovesharkSearchTrack
 	Inherits UrlSource
 	
-	Private __AccurateResult As SearchArtist.SearchArtistResult
+	Friend __AccurateResult As SearchArtist.SearchArtistResult
 	
 	Public Overrides ReadOnly Property SupportsDownload() As Boolean
 		Get

@@ -14,7 +14,7 @@ Friend Class Mp3ConversionTask
 		MyBase.New(source.RawUrl, destination)
 		Me._source = source
 		Me._destination = destination
-		Me.Work = AddressOf Me.Run
+		Me.DoWorkAction = AddressOf Me.Run
 	End Sub
 	
 	Private Sub Run()
@@ -102,7 +102,7 @@ Friend Class Mp3ConversionTask
 		If File.Exists(ffmpegPath) Then
 			Return ffmpegPath
 		End If
-		ffmpegPath = Bootstrap.Settings.DataDirectory & "\ffmpeg.exe"
+		ffmpegPath = Bootstrap.Settings.UserLocalAppData & "\ffmpeg.exe"
 		If File.Exists(ffmpegPath) Then
 			Return ffmpegPath
 		End If

@@ -20,7 +20,7 @@ Public Class ProgressOperation
 
     Public Sub New(configure As Action(Of ProgressOperation))
         Me.New()
-        qp = Sub() RunConfigure(configure)
+        DoWorkAction = Sub() RunConfigure(configure)
     End Sub
 
     Protected Sub New()

@@ -10,14 +10,14 @@ Public Class ProstoPleerSearch
         ' backslash-escaped quotes, hence the \" markers.
         r.Headers("x-requested-with") = "XMLHttpRequest"
         r.Referer = "http://prostopleer.com/#/search?q=" & Uri.EscapeDataString(Me.QueryNoAccents)
-        Dim s = Http.GetString(r, Nothing)
+        Dim s = Http.GetResponseText(r, Nothing)
 
         Dim spl As New HtmlChunker(s, "<li duration")
 
         For Each item In spl
             Dim id = item.GetBetween("file_id=\""", "\""", False)
             ' Link is the id followed by the lowercase MD5 hex of its ASCII bytes.
-            Dim link As String = "http://prostopleer.com/download/" & id & ByteHasher.Md5(System.Text.Encoding.ASCII.GetBytes(id)).ToLower
+            Dim link As String = "http://prostopleer.com/download/" & id & HashHelper.GetMD5Hash(System.Text.Encoding.ASCII.GetBytes(id)).ToLower
             ' Each chunk begins at "<li duration", so the first =\"...\" is the duration. CInt
             ' throws if it is not a number.
             Add(New UrlSource(link) With {.Artist = item.GetBetween("singer=\""", "\""", False), .Title = item.GetBetween("song=\""", "\""", False), .FileSize = ExtractFilesize(item, "size=\""", "\""", True), .Bitrate = ExtractBitrate(item, "rate=\""", " Kb/s"), .Duration = TimeSpan.FromSeconds(CInt(item.GetBetween("=\""", "\""", False)))}, False)

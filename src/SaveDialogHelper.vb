@@ -45,12 +45,12 @@ Public Class SaveDialogHelper
 
                     If Not writeable Then
                         MessageBox.Show(String.Format(StringResources.SaveFileOverwriteNotAvailable, Path.GetFileName(savePath)),
-                                        Context.Title, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                                        Context.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         Continue Do
                     End If
 
                     If MessageBox.Show(String.Format(StringResources.SaveFileOverwritePrompt, Path.GetFileName(savePath)),
-                                       Context.Title, MessageBoxButtons.YesNo,
+                                       Context.ApplicationName, MessageBoxButtons.YesNo,
                                        MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2) <> DialogResult.Yes Then
                         ' Declining to overwrite returns to the dialog instead of cancelling.
                         Continue Do

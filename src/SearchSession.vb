@@ -9,9 +9,9 @@ Public Class SearchSession
 		Failed = 2
 	End Enum
 	
-	Private _extraCount1 As Integer = 0
-	Private _extraCount2 As Integer = 0
-	Private _extraCount3 As Integer = 0
+	Friend _extraCount1 As Integer = 0
+	Friend _extraCount2 As Integer = 0
+	Friend _extraCount3 As Integer = 0
 	Private _resultCount As Integer = 0
 	Private _noMatchCount As Integer = 0
 	Private _nonYouTubeNoMatchCount As Integer = 0
@@ -79,12 +79,16 @@ Public Class SearchSession
 		Me._query = query
 		Me._normalizedQuery = TextTokenizer.RemoveDiacritics(query)
 		Me._words = TextTokenizer.SplitWords(Me._query)
-		Me.Work = AddressOf Me.Run
+		Me.DoWorkAction = AddressOf Me.Run
 		Me._excludedEngines = excludedEngines
 		Me._strictMatching = strictMatching
 		Me._startTime = DateTime.UtcNow
 	End Sub
 	
+	Public Overrides Sub Execute()
+		Me.Start()
+	End Sub
+
 	Public ReadOnly Property Query() As String
 		Get
 			Return Me._query
@@ -100,7 +104,7 @@ Public Class SearchSession
 				Continue For
 			End If
 			Dim attribute As EngineAttribute = DirectCast(engineType.GetCustomAttributes(GetType(EngineAttribute), False)(0), EngineAttribute)
-			If Bootstrap.IsEngineEnabled(attribute.EngineId) AndAlso Not Bootstrap.Settings.IsEngineDisabled(attribute.EngineId) AndAlso Not engineType.Equals(GetType(TinySongSearch)) Then
+			If Bootstrap.IsEngineEnabled(attribute.EngineId) AndAlso Not Bootstrap.Settings.ContainsInstantFix(attribute.EngineId) AndAlso Not engineType.Equals(GetType(TinySongSearch)) Then
 				started += 1
 				Me.StartEngine(engineType)
 			End If
@@ -147,7 +151,7 @@ Public Class SearchSession
 		End If
 		If Not Me.IsFailed() AndAlso Me._pending <= 2 AndAlso Me._nonYouTubeNoMatchCount < 8 Then
 			attribute = DirectCast(GetType(TinySongSearch).GetCustomAttributes(GetType(EngineAttribute), False)(0), EngineAttribute)
-			If Interlocked.Increment(Me._tinySongStarted) = 1 AndAlso Bootstrap.IsEngineEnabled(attribute.EngineId) AndAlso Not Bootstrap.Settings.IsEngineDisabled(attribute.EngineId) Then
+			If Interlocked.Increment(Me._tinySongStarted) = 1 AndAlso Bootstrap.IsEngineEnabled(attribute.EngineId) AndAlso Not Bootstrap.Settings.ContainsInstantFix(attribute.EngineId) Then
 				Me.StartEngine(GetType(TinySongSearch))
 			End If
 		End If

@@ -217,7 +217,7 @@ Partial Class SettingsForm
         '
         resources.ApplyResources(Me.InstallFirefoxAddonLinkLabel, "lnkInstallFirefoxAddon")
         Me.InstallFirefoxAddonLinkLabel.ActiveLinkColor = System.Drawing.Color.FromArgb(CType(CType(51, Byte), Integer), CType(CType(153, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.InstallFirefoxAddonLinkLabel.a(False)
+        Me.InstallFirefoxAddonLinkLabel.UnderlineOnHover = False
         Me.InstallFirefoxAddonLinkLabel.LinkColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(102, Byte), Integer), CType(CType(204, Byte), Integer))
         Me.InstallFirefoxAddonLinkLabel.Name = "lnkInstallFirefoxAddon"
         Me.InstallFirefoxAddonLinkLabel.TabStop = True
@@ -386,7 +386,7 @@ Partial Class SettingsForm
         '
         resources.ApplyResources(Me.ImproveTranslationLinkLabel, "linkImproveTranslation")
         Me.ImproveTranslationLinkLabel.ActiveLinkColor = System.Drawing.Color.FromArgb(CType(CType(51, Byte), Integer), CType(CType(153, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.ImproveTranslationLinkLabel.a(False)
+        Me.ImproveTranslationLinkLabel.UnderlineOnHover = False
         Me.ImproveTranslationLinkLabel.LinkColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(102, Byte), Integer), CType(CType(204, Byte), Integer))
         Me.ImproveTranslationLinkLabel.Name = "linkImproveTranslation"
         Me.ImproveTranslationLinkLabel.TabStop = True
@@ -403,7 +403,7 @@ Partial Class SettingsForm
         '
         resources.ApplyResources(Me.TranslateLinkLabel, "linkTranslate")
         Me.TranslateLinkLabel.ActiveLinkColor = System.Drawing.Color.FromArgb(CType(CType(51, Byte), Integer), CType(CType(153, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.TranslateLinkLabel.a(False)
+        Me.TranslateLinkLabel.UnderlineOnHover = False
         Me.TranslateLinkLabel.LinkColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(102, Byte), Integer), CType(CType(204, Byte), Integer))
         Me.TranslateLinkLabel.Name = "linkTranslate"
         Me.TranslateLinkLabel.TabStop = True

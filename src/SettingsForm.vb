@@ -59,7 +59,7 @@ Partial Public Class SettingsForm
         Me.AutoCloseDownloadWindowCheckBox.Checked = Bootstrap.Settings.AutoCloseDownloadWindow
         Me.AutoCloseAutoDownloadCheckBox.Checked = Bootstrap.Settings.AutoCloseAutoDownload
 
-        Me.SearchUpdatesCheckBox.Checked = Bootstrap.Context.UpdateManager.CheckForUpdates
+        Me.SearchUpdatesCheckBox.Checked = Bootstrap.Context.UpdateManager.IsAutoCheckEnabled()
 
         Me.ShowColorsCheckBox.Checked = Bootstrap.Settings.ShowSongStatsColors
         Me.LogFileCheckBox.Checked = Bootstrap.Settings.EnableLogFile
@@ -67,7 +67,7 @@ Partial Public Class SettingsForm
         Me.SpellCheckCheckBox.Checked = Bootstrap.Settings.SpellCheck
         Me.AutomaticMp3ConversionCheckBox.Checked = Bootstrap.Settings.AutomaticMp3Conversion
         Me.NeverAskDownloadLocationCheckBox.Checked = Bootstrap.Settings.NeverAskDownloadLocation
-        Me.AutoDownloadPathLabel.Text = Bootstrap.Settings.GetDownloadsFolder()
+        Me.AutoDownloadPathLabel.Text = Bootstrap.Settings.DownloadsFolder
 
         SearchEnginesListView.BeginUpdate()
         SearchEnginesListView.Clear()
@@ -77,7 +77,7 @@ Partial Public Class SettingsForm
             Dim engine As EngineAttribute = CType(engineType.GetCustomAttributes(GetType(EngineAttribute), False)(0), EngineAttribute)
             Dim item As New ListViewItem(engine.DisplayName)
             item.Tag = engine
-            item.Checked = Bootstrap.IsEngineEnabled(engine.Name)
+            item.Checked = Bootstrap.IsEngineEnabled(engine.EngineId)
             SearchEnginesListView.Items.Add(item)
         Next
         SearchEnginesListView.EndUpdate()
@@ -139,12 +139,12 @@ Partial Public Class SettingsForm
         For Each checkedToBeEnabled As ListViewItem In SearchEnginesListView.Items
             ' Stored inverted as "Disable-<Name>" = True for each unchecked engine. The Tag set at
             ' load supplies the Name.
-            Bootstrap.Settings.SetValue("Disable-" & CType(checkedToBeEnabled.Tag, EngineAttribute).Name, Not checkedToBeEnabled.Checked)
+            Bootstrap.Settings("Disable-" & CType(checkedToBeEnabled.Tag, EngineAttribute).EngineId) = Not checkedToBeEnabled.Checked
         Next
 
         ' Turning update checks off needs confirmation. On cancel the box is re-checked and the
         ' method returns before the remaining settings are applied.
-        If (Bootstrap.Context.UpdateManager.CheckForUpdates AndAlso SearchUpdatesCheckBox.Checked = False) Then
+        If (Bootstrap.Context.UpdateManager.IsAutoCheckEnabled() AndAlso SearchUpdatesCheckBox.Checked = False) Then
             If MessageBox.Show(StringResources.SettingsDisableUpdatesWarning, Bootstrap.Context.ApplicationName, MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2) <> Windows.Forms.DialogResult.OK Then
                 Me.SearchUpdatesCheckBox.Checked = True
                 Return
@@ -165,7 +165,7 @@ Partial Public Class SettingsForm
         Bootstrap.Settings.EnableLogFile = LogFileCheckBox.Checked
         Bootstrap.Settings.DefaultActionDownload = DefaultActionComboBox.SelectedIndex = 1
 
-        Bootstrap.Context.UpdateManager.CheckForUpdates = SearchUpdatesCheckBox.Checked
+        Bootstrap.Context.UpdateManager.SetAutoCheckEnabled(SearchUpdatesCheckBox.Checked)
         Bootstrap.Settings.HelpImprove = HelpImproveCheckBox.Checked
         Bootstrap.Settings.SpellCheck = SpellCheckCheckBox.Checked
         Bootstrap.Settings.AutoCloseAutoDownload = AutoCloseAutoDownloadCheckBox.Checked
@@ -178,10 +178,10 @@ Partial Public Class SettingsForm
             ' method keeps running after the main form is told to close, so the download manager
             ' and log settings below are still applied and saved.
             Bootstrap.Settings.Language = LanguageCodes(LanguagesComboBox.SelectedIndex)
-            Bootstrap.Settings.Save(True)
+            Bootstrap.Settings.SaveSettings(True)
             Process.Start(Application.ExecutablePath)
 
-            AppHost.Instance.MainForm.Close()
+            My.Application.MainForm.Close()
         End If
 
         ' Index 0 is always the "none" entry, which is stored as Nothing.
@@ -203,7 +203,7 @@ Partial Public Class SettingsForm
             End If
         End If
 
-        Bootstrap.Settings.Save(True)
+        Bootstrap.Settings.SaveSettings(True)
 
         Me.Close()
     End Sub
@@ -230,7 +230,7 @@ Partial Public Class SettingsForm
         ' Rating is offered only for the language that was active at load and not yet rated.
         ' SendRating reports StringResources.Culture, so previewing another language hides the
         ' controls.
-        Me.ShowRateControls = _PrevLanguageIndex = LanguagesComboBox.SelectedIndex AndAlso CInt(Bootstrap.Settings.GetValue("Rated-" & LanguageCodes(LanguagesComboBox.SelectedIndex))) <> 1
+        Me.ShowRateControls = _PrevLanguageIndex = LanguagesComboBox.SelectedIndex AndAlso CInt(Bootstrap.Settings("Rated-" & LanguageCodes(LanguagesComboBox.SelectedIndex))) <> 1
 
         ' Inject authors
         Dim InjectString As String = TranslationAuthors(LanguagesComboBox.SelectedIndex)
@@ -263,19 +263,19 @@ Partial Public Class SettingsForm
 
         ProgressDialog.ShowProgress(StringResources.SubmitTranslationRatingProgressTitle, operation, Me)
 
-        If operation.IsSuccess Then
+        If operation.IsSucceeded() Then
             Me.ShowRateControls = False
             ' Marks this language as rated so the controls stay hidden on later visits. The
             ' selected index equals the active language here, because the controls are only
             ' visible in that case.
-            Bootstrap.Settings.SetValue("Rated-" & LanguageCodes(LanguagesComboBox.SelectedIndex), 1)
+            Bootstrap.Settings("Rated-" & LanguageCodes(LanguagesComboBox.SelectedIndex)) = 1
 
             MessageBox.Show(Me, "Thank you for your feedback.", Bootstrap.Context.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
             RatingComboBox.Enabled = True
 
-            If operation.CanReportError Then
-                Bootstrap.Context.AnonymousReportingManager.SendReport(StringResources.SubmitTranslationRatingError, operation.Exception, Me)
+            If operation.HasError() Then
+                Bootstrap.Context.AnonymousReportingManager.ReportError(StringResources.SubmitTranslationRatingError, operation.GetError(), Me)
             End If
         End If
     End Sub
@@ -303,15 +303,15 @@ Partial Public Class SettingsForm
 
         Dim browser As FolderBrowserDialog = New FolderBrowserDialog()
         browser.Description = StringResources.SettingsBrowseDownloadFolderPrompt
-        browser.SelectedPath = Bootstrap.Settings.GetDownloadsFolder()
+        browser.SelectedPath = Bootstrap.Settings.DownloadsFolder
         browser.ShowNewFolderButton = True
 
         If (browser.ShowDialog(Me) = Windows.Forms.DialogResult.OK) Then
-            Bootstrap.Settings.SetDownloadsFolder(browser.SelectedPath)
+            Bootstrap.Settings.DownloadsFolder = browser.SelectedPath
             Bootstrap.Settings.EnsureDownloadsFolder()
         End If
 
-        Me.AutoDownloadPathLabel.Text = Bootstrap.Settings.GetDownloadsFolder()
+        Me.AutoDownloadPathLabel.Text = Bootstrap.Settings.DownloadsFolder
     End Sub
 
     Private Sub SettingsTabControl_Selected(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TabControlEventArgs) Handles SettingsTabControl.Selected

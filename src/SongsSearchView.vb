@@ -32,7 +32,7 @@ Public Class SongsSearchView
         ' reassigning it below sorts once.
         Dim tmp As System.Collections.IComparer = ResultsList.ListViewItemSorter
         ResultsList.ListViewItemSorter = Nothing
-        For Each mp3 As SearchResult In eventArgs.b()
+        For Each mp3 As SearchResult In eventArgs.Items
             haveresults = True
             Dim item As New ListViewItem(mp3.Name)
             mp3.PopulateListItem(item)
@@ -49,7 +49,7 @@ Public Class SongsSearchView
 
         ' This call is required by the designer.
         InitializeComponent()
-        ResultsList.ListViewItemSorter = New ColumnSorter(ColumnSorter.SortColumn.e)
+        ResultsList.ListViewItemSorter = New ColumnSorter(ColumnSorter.SortColumn.Relevance)
         ' Add any initialization after the InitializeComponent() call.
         PleaseWaitLabel.Text = StringResources.PleaseWaitLabel()
     End Sub
@@ -65,22 +65,22 @@ Public Class SongsSearchView
     Public Sub OpenSelected()
         ' Session is Nothing under the parameterless constructor; the counters are then skipped.
         If Me.Session IsNot Nothing Then
-            Me.Session.ahr += 1
+            Me.Session._extraCount1 += 1
         End If
         ' Requires a selection; SelectedResult is Nothing otherwise.
         SelectedResult.Preview(Me)
     End Sub
     Private Sub DownloadFile()
         If Me.Session IsNot Nothing Then
-            Me.Session.ahq += 1
+            Me.Session._extraCount2 += 1
         End If
         ' Changes is set only by the two-argument constructor.
-        Me.Changes.e()
+        Me.Changes.StopPreview()
         SelectedResult.Play(Me)
     End Sub
     Private Sub AddFile()
         If Me.Session IsNot Nothing Then
-            Me.Session.f += 1
+            Me.Session._extraCount3 += 1
         End If
         SelectedResult.Enqueue(Me.Changes)
     End Sub
@@ -121,7 +121,7 @@ Public Class SongsSearchView
     Private Sub mnuFileDownload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DownloadMp3MenuItem.Click
         ' The cast relies on this item being visible only for a PreviewableResult.
         Dim oMP3SongSearch As PreviewableResult = CType(Me.SelectedResult, PreviewableResult)
-        oMP3SongSearch.a(Me, False, True)
+        oMP3SongSearch.DownloadMp3(Me)
     End Sub
 
     Private Sub mnuFilePlay_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PreviewMenuItem.Click
@@ -167,8 +167,8 @@ Public Class SongsSearchView
         Dim column As ColumnSorter.SortColumn = e.Column
         ' Clicking the current sort column flips its direction; any other column starts with the
         ' sorter's default direction.
-        If column = sorter.b Then
-            ResultsList.ListViewItemSorter = New ColumnSorter(column, Not sorter.a)
+        If column = sorter.Column Then
+            ResultsList.ListViewItemSorter = New ColumnSorter(column, Not sorter.Descending)
         Else
             ResultsList.ListViewItemSorter = New ColumnSorter(column)
         End If

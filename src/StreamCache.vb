@@ -46,7 +46,7 @@ Public Class StreamCache
         Dim cookies As CookieContainer
         Dim requestStream As IO.Stream
         Dim data As Byte()
-        Dim req = Http.HttpWebRequestWithProxy("http://null3d.com/login/", True)
+        Dim req = Http.CreateRequest("http://null3d.com/login/", True)
         req.Method = "POST"
         req.ContentType = "application/x-www-form-urlencoded"
         req.AllowAutoRedirect = False
@@ -63,14 +63,14 @@ Public Class StreamCache
     End Function
 
     Private Shared Function GetNull3dRequest(ByVal parameters As Dictionary(Of String, String)) As HttpWebRequest
-        Dim req = Http.HttpWebRequestWithProxy(parameters("url").Replace("null3d.com", "www.null3d.com"), False)
+        Dim req = Http.CreateRequest(parameters("url").Replace("null3d.com", "www.null3d.com"), False)
         req.CookieContainer = null3dCookies.GetValue()
         req.Referer = "http://null3d.com/"
         Return req
     End Function
 
     Private Shared Function GetGenericRequest(ByVal parameters As Dictionary(Of String, String)) As HttpWebRequest
-        Dim req = Http.HttpWebRequestWithProxy(parameters("url"), False)
+        Dim req = Http.CreateRequest(parameters("url"), False)
         Return req
     End Function
 

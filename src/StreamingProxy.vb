@@ -63,11 +63,11 @@ Public Class StreamingProxy
     End Sub
 
     Public Shared Function IsProxyResponding() As Boolean
-        Dim req = Http.HttpWebRequestWithProxy("http://127.0.0.1:" & Port.ToString() & "/garbefen-proxy-test", False)
+        Dim req = Http.CreateRequest("http://127.0.0.1:" & Port.ToString() & "/garbefen-proxy-test", False)
         req.Timeout = 10000
         req.ReadWriteTimeout = 10000
         Try
-            If Http.HttpWebRequestWithProxy(req, Nothing) = "garbefen-streaming-proxy-ok" Then Return True
+            If Http.GetResponseText(req, Nothing) = "garbefen-streaming-proxy-ok" Then Return True
         Catch ex As Exception
         End Try
         Return False
@@ -75,7 +75,7 @@ Public Class StreamingProxy
     End Function
 
     Public Shared Sub TestStreamingProxy()
-        CType(Bootstrap.Settings, RegistrySettings).SetValue("StreamingProxyTestErrorMessage", Nothing)
+        Bootstrap.Settings("StreamingProxyTestErrorMessage") = Nothing
 
         Diagnostics.Process.Start(IO.Path.GetDirectoryName(Application.ExecutablePath) & "\Garbefen.exe", "/Proxy /SilentTest")
 
@@ -87,12 +87,12 @@ Public Class StreamingProxy
         Bootstrap.Settings.IsStreamingProxyTested = True
         Bootstrap.Settings.SaveSettings(False)
 
-        Bootstrap.LogStat("StreamingProxyTest", New Object() {connected, If(connected, Nothing, Bootstrap.Settings.GetValue("StreamingProxyTestErrorMessage")), SecurityProductLister.ListSecurityProducts()})
+        Bootstrap.LogStat("StreamingProxyTest", New Object() {connected, If(connected, Nothing, Bootstrap.Settings("StreamingProxyTestErrorMessage")), SecurityProductLister.ListSecurityProducts()})
     End Sub
 
     Public Shared Sub StartListening()
 
-        Dim silentTest = AppHost.Instance.CommandLineArgs.Contains("/SilentTest")
+        Dim silentTest = My.Application.CommandLineArgs.Contains("/SilentTest")
 
         Try
             downloadCache = New Dictionary(Of String, StreamCache)
@@ -113,9 +113,9 @@ Public Class StreamingProxy
                     If IsProxyResponding() Then
                         Environment.Exit(0)
                     Else
-                        Dim index = AppHost.Instance.CommandLineArgs.IndexOf("/RequiredBy")
-                        If index <> -1 AndAlso index + 1 < AppHost.Instance.CommandLineArgs.Count Then
-                            Dim requiredBy = AppHost.Instance.CommandLineArgs(index + 1)
+                        Dim index = My.Application.CommandLineArgs.IndexOf("/RequiredBy")
+                        If index <> -1 AndAlso index + 1 < My.Application.CommandLineArgs.Count Then
+                            Dim requiredBy = My.Application.CommandLineArgs(index + 1)
                             If Not silentTest Then MessageBox.Show(String.Format(StringResources.StreamingProxyPortAlreadyUsed(), requiredBy, Port), "Garbefen", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End If
                         Environment.Exit(1)

@@ -56,7 +56,7 @@ Public Class StreamingUrlEntry
         Dim url = MyBase.ResolveUrl()
         If url.Contains("preview.mp3") Then Return
         If Me.customTimeout.HasValue = False Then
-            Me.customTimeout = Date.UtcNow.AddSeconds(Integer.Parse(HtmlSlicer.a(url, "timeout=", False).AsString))
+            Me.customTimeout = Date.UtcNow.AddSeconds(Integer.Parse(HtmlSlicer.After(url, "timeout=", False).AsString))
         End If
     End Sub
 
@@ -90,11 +90,11 @@ Public Class StreamingUrlEntry
         End If
 
         ProgressDialog.ShowProgress(StringResources.RetrievingFullUrl, t, owner)
-        ' Every path other than t.aa() returns Nothing, and callers then stop.
-        If t.aa() Then Return DirectCast(t, IResultBox(Of String)).a()
-        If t.s() Then
-            Bootstrap.Context.akj.ReportError(StringResources.GetSongFullUrlError, t.p(), Nothing)
-            Bootstrap.LogStat("FullUrlErr", New Object() {Me.RawUrl, SearchEngine.InternalName, t.p().Message})
+        ' Every path other than t.IsSucceeded() returns Nothing, and callers then stop.
+        If t.IsSucceeded() Then Return DirectCast(t, IResultBox(Of String)).GetResult()
+        If t.HasError() Then
+            Bootstrap.Context.AnonymousReportingManager.ReportError(StringResources.GetSongFullUrlError, t.GetError(), Nothing)
+            Bootstrap.LogStat("FullUrlErr", New Object() {Me.RawUrl, SearchEngine.InternalName, t.GetError().Message})
             Return Nothing
         End If
         Return Nothing

@@ -36,8 +36,8 @@ Public Class UpdateChecker
             Return
         End If
 
-        If (operation.IsError) Then
-            _app.UIService.Dialog(String.Format(UpdateStrings.UpdateError, _app.ProductName), owner)
+        If (operation.HasError()) Then
+            MessageBox.Show(owner, String.Format(UpdateStrings.UpdateError, _app.ApplicationName), _app.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return
         End If
 
@@ -48,7 +48,7 @@ Public Class UpdateChecker
             Return
         End If
 
-        MessageBox.Show(String.Format(UpdateStrings.UpdateUpToDate, _app.Name), _app.Name, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+        MessageBox.Show(String.Format(UpdateStrings.UpdateUpToDate, _app.ApplicationName), _app.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
     End Sub
 
     Public Sub CheckAutomatically()
@@ -97,12 +97,12 @@ Public Class UpdateChecker
         End If
 
         _currentlySaying = True
-        Dim dialog = New UpdateDialog(_app.Name, response.GetValue("UpdateShortText"), response.GetValue("UpdateLongText"), Not (String.IsNullOrEmpty(response.GetValue("UpdateUrl"))))
+        Dim dialog = New UpdateDialog(_app.ApplicationName, response.GetValue("UpdateShortText"), response.GetValue("UpdateLongText"), Not (String.IsNullOrEmpty(response.GetValue("UpdateUrl"))))
         If (dialog.ShowDialog() = DialogResult.OK) Then
             Dim op = New ProgressOperation(Sub(progress As ProgressOperation) UpdateApplicationWorker(progress, response))
             ProgressDialog.ShowProgress(UpdateStrings.UpdateDownloadingWindowTitle, op, dialog)
-            If (op.IsError) Then
-                _app.UIService.Dialog(UpdateStrings.UpdateDownloadError, op.ErrorException, Nothing)
+            If (op.HasError()) Then
+                _app.AnonymousReportingManager.ReportError(UpdateStrings.UpdateDownloadError, op.GetError(), Nothing)
             End If
         Else
             CloseUpdateWindow()
@@ -156,8 +156,8 @@ Public Class UpdateChecker
                 Throw CancellationErrors.CanceledError
             End If
 
-            If (download.IsError) Then
-                Throw download.ErrorException
+            If (download.HasError()) Then
+                Throw download.GetError()
             End If
         Catch ex2 As Exception
             If ex2 Is CancellationErrors.CanceledError Then

@@ -21,7 +21,7 @@ Public Class WrzutaSearch
     Private Function GetMp3Link(ByVal s As String) As String
         Dim id = HtmlSlicer.GetBetween(s, "audio/", "/", False)
         Dim url = HtmlSlicer.GetBetween(s, "http://", ".wrzuta", False)
-        Return HtmlSlicer.GetBetween(Http.DownloadString("http://" & url & ".wrzuta.pl/xml/plik/" & id & "/wrzuta.pl/undefined/847471", False, Nothing), "<fileId><![CDATA[", "]]", False)
+        Return HtmlSlicer.GetBetween(Http.GetString("http://" & url & ".wrzuta.pl/xml/plik/" & id & "/wrzuta.pl/undefined/847471", False, Nothing), "<fileId><![CDATA[", "]]", False)
     End Function
 
 
