@@ -78,8 +78,9 @@ Public Class ProgressReporter
         _operation = operation
     End Sub
 
+    ''' <summary>True where the taskbar shows a window's progress: Windows with the taskbar.</summary>
     Public Shared Function IsTaskbarSupported() As Boolean
-        Return ShellTaskbar.IsPlatformSupported
+        Return ShellTaskbar.IsPlatformSupported AndAlso Environment.OSVersion.Platform = PlatformID.Win32NT
     End Function
 
     Public Sub AddControl(control As Control)

@@ -32,11 +32,10 @@ Namespace Global
         Private Sub New()
         End Sub
 
-        ''' <summary>True only on Windows 7 (6.1) or later; False here, under Mono on Linux.</summary>
+        ''' <summary>The stand-in takes jump lists and progress everywhere; it shows nothing.</summary>
         Public Shared ReadOnly Property IsPlatformSupported As Boolean
             Get
-                Dim os = Environment.OSVersion
-                Return os.Platform = PlatformID.Win32NT AndAlso os.Version >= New Version(6, 1)
+                Return True
             End Get
         End Property
 
