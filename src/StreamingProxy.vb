@@ -160,7 +160,7 @@ Public Class StreamingProxy
                 writer.WriteLine("Content-Length: " & "garbefen-streaming-proxy-ok".Length)
                 writer.WriteLine("Content-Type: text/plain")
                 writer.WriteLine()
-                writer.WriteLine("garbefen-streaming-proxy-ok")
+                writer.Write("garbefen-streaming-proxy-ok")
                 writer.Close()
                 client.Close()
                 Return

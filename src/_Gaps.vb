@@ -32,22 +32,6 @@ Public Class ClickableLink
     End Sub
 End Class
 
-'== ClientConnection
-Public Class ClientConnection
-    Implements IDisposable
-    Public IsConnectionBuffered As Boolean
-    Public Stream As IO.Stream
-    Public BytesInClientCache As Integer
-    Public Sub New(cache As StreamCache, client As Net.Sockets.TcpClient)
-    End Sub
-    Public Sub Invoke()
-    End Sub
-    Public Sub EnterLoopAndDo()
-    End Sub
-    Public Sub Dispose() Implements IDisposable.Dispose
-    End Sub
-End Class
-
 '== DidYouMeanControl
 Public Class DidYouMeanControl
     Inherits Control
@@ -63,43 +47,6 @@ Public Class DidYouMeanControl
     End Sub
     Public Sub OnParentMouseDown(lParam As Integer)
     End Sub
-End Class
-
-'== Grooveshark
-Public MustInherit Class GroovesharkRequestBuilder(Of TParams, TResponse)
-    Public Overridable Function AllowedMobile() As Boolean
-        Return False
-    End Function
-    Protected MustOverride Function GetMethodName() As String
-    Protected Overridable Function GetClientFix() As GrooveFix
-        Return Nothing
-    End Function
-End Class
-Public Class GrooveFix
-End Class
-Public Class GetStreamKeyFromSongIDEx
-    Public Class GetStreamKeyFromSongIDExResult
-    End Class
-End Class
-Public Class GroovesharkClient
-    Public Shared JSQueue As GrooveFix
-    Public SessionID As String
-    Public Sub New(a As Boolean, b As Object, c As Boolean, d As Object)
-    End Sub
-    Public Sub New(parameters As Dictionary(Of String, String))
-    End Sub
-    Public Function SearchArtist(query As String) As SearchArtist.getSearchArtistResultsResponse
-        Return Nothing
-    End Function
-    Public Function Ex_SerializeParameters() As String
-        Return Nothing
-    End Function
-    Public Function GetMusicStream(songId As Integer, artistId As Integer) As MusicStream
-        Return Nothing
-    End Function
-    Public Class MusicStream
-        Public Response As Net.HttpWebResponse
-    End Class
 End Class
 
 '== HistoryForm
