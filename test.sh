@@ -8,10 +8,12 @@ if ! command -v mono >/dev/null || ! command -v xvfb-run >/dev/null || ! command
   apt-get update -q && apt-get install -y -q mono-complete xvfb xauth ffmpeg
 fi
 dotnet build -c Release stubs/WebStub/WebStub.vbproj -v q -nologo
+dotnet build tests/GarbefenTests -v q -nologo
 eval "$(stubs/Desktop/register.sh)"
+export DOTNET_CLI_HOME="$HOME" NUGET_PACKAGES="${NUGET_PACKAGES:-$HOME/.nuget/packages}"
 export HOME="$(mktemp -d)" MONO_IOMAP=all GARBEFEN_STUB_LOG="$(mktemp -d)" GARBEFEN_DESKTOP_LOG="$(mktemp -d)/desktop.log"
 mono stubs/WebStub/bin/Release/net48/WebStub.exe 18080 --latest-version 99.0.0.0 > "$GARBEFEN_STUB_LOG/server.out" 2>&1 &
 STUB=$!
 trap 'kill $STUB 2>/dev/null; pkill -f "Garbefen.exe /Proxy" 2>/dev/null || true' EXIT
 export http_proxy=http://127.0.0.1:18080 no_proxy=127.0.0.1,localhost
-xvfb-run -a dotnet test tests/GarbefenTests -nologo
+xvfb-run -a dotnet test tests/GarbefenTests --no-build -nologo
