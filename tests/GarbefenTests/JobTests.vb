@@ -1,0 +1,117 @@
+Imports System.IO
+Imports System.Net
+
+''' <summary>
+''' One test a job, through the program's own classes, against the local web replacement that
+''' test.sh starts behind http_proxy.
+''' </summary>
+Public Class JobTests
+    Private Shared Function Search(query As String) As List(Of SearchResult)
+        StartProgram()
+        Dim results As New List(Of SearchResult)
+        Dim session As New SearchSession(query, False)
+        RunToCompletion(session, Sub(v) If TypeOf v Is LibraryCollection Then SyncLock results : results.AddRange(DirectCast(v, LibraryCollection).Items) : End SyncLock)
+        Assert.False(session.HasError())
+        Return results
+    End Function
+
+    <Fact>
+    Public Sub SongSearchListsEveryEnginesMatchesWithTheirDetails()
+        Dim results = Search("daft punk one more time")
+        Dim engines = results.Select(Function(r) r.SearchEngine.GetType()).Distinct().ToList()
+        Assert.Contains(GetType(DilanDauSearch), engines)
+        Assert.Contains(GetType(TinySongSearch), engines)
+        Assert.Contains(GetType(YouTubeSearch), engines)
+        Assert.True(engines.Count >= 8, String.Join(", ", engines))
+        Dim prosto = results.OfType(Of UrlSource).First(Function(r) TypeOf r.SearchEngine Is ProstoPleerSearch)
+        Assert.Equal(192, prosto.Bitrate)
+        Assert.Equal(320, prosto.Duration.TotalSeconds)
+        Assert.All(results, Sub(r) Assert.True(r.HasNoQueryMatch, r.Name))
+    End Sub
+
+    <Fact>
+    Public Sub EngineDisabledInSettingsIsLeftOutOfTheNextSearch()
+        StartProgram()
+        Bootstrap.Settings("Disable-DilanDau.com-7") = True
+        Try
+            Assert.DoesNotContain(Search("coldplay yellow"), Function(r) TypeOf r.SearchEngine Is DilanDauSearch)
+        Finally
+            Bootstrap.Settings("Disable-DilanDau.com-7") = Nothing
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ArtistInformationComesFromLastFm()
+        StartProgram()
+        Dim artist = LastFmArtistSearch.SearchArtist("Radiohead", "en")
+        Assert.Contains("Sigur Rós", artist.SimilarArtists)
+        Assert.False(String.IsNullOrEmpty(artist.Summary))
+        Assert.StartsWith("http://userserve-ak.last.fm/serve/252/", artist.ImageUrl)
+    End Sub
+
+    <Fact>
+    Public Sub BuyMusicResolvesTheAmazonPage()
+        StartProgram()
+        Dim url = AmazonResolver.ResolveDownloadUrl(New FunctionOperation(Of String)(Function(o) Nothing), "Madonna Hung Up")
+        Assert.StartsWith("http://", url)
+        Assert.Contains("hung-up", url.ToLower())
+    End Sub
+
+    <Fact>
+    Public Sub SettingsSurviveARestart()
+        StartProgram()
+        Dim folder = Path.Combine(Path.GetTempPath(), "garbefen-downloads")
+        Bootstrap.Settings.DownloadsFolder = folder
+        Bootstrap.Settings.SpellCheck = False
+        Bootstrap.Settings.SaveSettings(True)
+        Dim reloaded As New AppSettings()
+        Assert.Equal(folder, reloaded.DownloadsFolder)
+        Assert.False(reloaded.SpellCheck)
+        Bootstrap.Settings.SpellCheck = True
+        Bootstrap.Settings.SaveSettings(True)
+    End Sub
+
+    <Fact>
+    Public Sub UpdateServiceOffersTheNewerVersion()
+        StartProgram()
+        Dim response = Bootstrap.Context.CallService("CheckUpdates", New Specialized.NameValueCollection From {{"UpdatesData", "ManualUpdate"}, {"ForceExe", "1"}, {"Installed", "0"}})
+        Assert.Equal("1", response("UpdateAvailable"))
+        Assert.StartsWith("http://", response("UpdateUrl"))
+    End Sub
+
+    <Fact>
+    Public Sub StatisticsAndLogAreWrittenAndCleared()
+        StartProgram()
+        Bootstrap.Settings.EnableLogFile = True
+        Bootstrap.LogStat("TestStat", 1.5, "x")
+        Bootstrap.WriteLog("test line")
+        Dim stats = Path.Combine(Bootstrap.Settings.UserLocalAppData, "Stats.dat")
+        Assert.Contains(vbTab & "TestStat" & vbTab & "1.5" & vbTab & "x", ReadShared(stats))
+        Assert.Contains("test line", ReadShared(Bootstrap.LogFilePath))
+        Bootstrap.ClearStats()
+        Bootstrap.ClearLog()
+        Assert.False(File.Exists(stats))
+        Assert.False(File.Exists(Bootstrap.LogFilePath))
+    End Sub
+
+    Private Shared Function ReadShared(file As String) As String
+        Using reader As New StreamReader(New FileStream(file, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+            Return reader.ReadToEnd()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub FinishedDownloadJoinsRecentItemsAndTheJumpList()
+        StartProgram()
+        Dim song = Path.Combine(Path.GetTempPath(), "Recent Song.mp3")
+        File.WriteAllText(song, "x")
+        Bootstrap.AddRecentItem(song)
+        Dim deadline = Now.AddSeconds(20)
+        Do Until (JumpList.Current IsNot Nothing AndAlso JumpList.Current.CustomCategories.SelectMany(Function(c) c.JumpListItems).Any(Function(i) DirectCast(i, JumpListLink).Title = "Recent Song")) OrElse Now > deadline
+            Threading.Thread.Sleep(100)
+        Loop
+        Assert.StartsWith(song, CStr(Bootstrap.Settings("RecentItems")))
+        Assert.Contains(JumpList.Current.UserTasks, Function(t) DirectCast(t, JumpListLink).Arguments = "/AutomaticMode")
+        Assert.Contains(JumpList.Current.CustomCategories.SelectMany(Function(c) c.JumpListItems), Function(i) DirectCast(i, JumpListLink).Title = "Recent Song")
+    End Sub
+End Class
