@@ -1,7 +1,8 @@
 Namespace My
     ''' <summary>
     ''' The start: settings, the context and its error reporter first, then the streaming proxy
-    ''' (/Proxy) or a window (/AutomaticMode opens the automatic download, else the main window).
+    ''' (/Proxy), the uninstall survey (/Uninstall) or a window (/AutomaticMode opens the automatic
+    ''' download, else the main window).
     ''' </summary>
     Partial Friend Class MyApplication
         Protected Overrides Function OnStartup(e As ApplicationServices.StartupEventArgs) As Boolean
@@ -9,6 +10,11 @@ Namespace My
             Bootstrap.Context.AnonymousReportingManager = New ErrorReporter(Bootstrap.Context)
             If e.CommandLine.Contains("/Proxy") Then
                 StreamingProxy.StartListening()
+                Return False
+            End If
+            ' The uninstaller's survey runs alone: the program ends when it closes.
+            If e.CommandLine.Contains("/Uninstall") Then
+                Bootstrap.ShowUninstallSurvey()
                 Return False
             End If
             Return MyBase.OnStartup(e)

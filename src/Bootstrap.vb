@@ -75,6 +75,15 @@ Module Bootstrap
         Return reasons
     End Function
 
+    ''' <summary>The uninstall survey (/Uninstall): the feedback dialog listing the reasons.</summary>
+    Friend Sub ShowUninstallSurvey()
+        Dim reasons = CreateUninstallReasons()
+        reasons.Populate()
+        Using dialog As New ErrorDialog(Context, reasons)
+            dialog.ShowDialog()
+        End Using
+    End Sub
+
     Public ReadOnly Property LogFilePath As String
         Get
             Return Settings.UserLocalAppData & "\Garbefen.log"

@@ -13,7 +13,7 @@ Public Class ProgressDialog
         _reporter.AddControl(btnCancel)
         _reporter.AddControl(prgProgressBar)
         _reporter.AddControl(Me)
-        ' Hiding ends the modal ShowDialog loop.
+        ' Completion ends the modal ShowDialog loop (HideDialog).
         AddHandler Progress.Completed, AddressOf HideDialog
     End Sub
 
@@ -27,7 +27,9 @@ Public Class ProgressDialog
     End Sub
 
     Public Sub HideDialog()
-        Me.Hide()
+        ' Setting the result closes the modal dialog and enables its owner again; under Mono, Hide
+        ' ends the loop but leaves the owner disabled.
+        Me.DialogResult = DialogResult.OK
     End Sub
 
 End Class

@@ -192,7 +192,7 @@ Public Class UpdateChecker
     End Function
 
     Private Sub SetLastCheckTicks(ByVal value As Long)
-        Microsoft.Win32.Registry.SetValue(_app.RegistryRoot, "LastAutomaticUpdateCheck", value, Microsoft.Win32.RegistryValueKind.String)
+        Microsoft.Win32.Registry.SetValue(_app.RegistryRoot, "LastAutomaticUpdateCheck", value.ToString(), Microsoft.Win32.RegistryValueKind.String)
     End Sub
 
     Private _app As ApplicationInfo

@@ -168,44 +168,12 @@ Public Class ResultsListView
     Inherits ListView
 End Class
 
-'== UninstallReason
-Public Class UninstallReason
-    Public Sub New(id As String, text As String)
-    End Sub
-    Public Sub New(id As String, text As String, comments As String)
-    End Sub
-End Class
-
 '== Mp3Info
 Public Class Mp3Info
     Public IsParsed As Boolean
     Public Bitrate, Duration As Integer
     Public Size As Long
     Public Sub Parse(buffer As Byte(), length As Integer, totalLength As Integer)
-    End Sub
-End Class
-
-'== Dialogs
-Public Enum ErrorDialogKind
-    Comment
-    Suggestion
-    BugReport
-    Question
-    Uninstall
-End Enum
-Public Class ErrorDialog
-    Inherits Form
-    Public Sub New(kind As ErrorDialogKind, app As ApplicationInfo, details As String)
-    End Sub
-End Class
-Public Class ReportDialog
-    Inherits Form
-    Public Sub New(reporter As ErrorReporter, text As String, app As ApplicationInfo, ex As Exception, fatal As Boolean)
-    End Sub
-End Class
-Public Class UpdateDialog
-    Inherits Form
-    Public Sub New(name As String, shortText As String, longText As String, hasUrl As Boolean)
     End Sub
 End Class
 
