@@ -118,48 +118,11 @@ Public Class HistoryForm
     End Sub
 End Class
 
-'== ShellLauncher
-Partial Public Class ShellLauncher
-    Private Shared Sub OpenFileWithWMP(url As String)
-    End Sub
-End Class
-
 '== ItemChanges
 Public Class ItemChanges
     Public Sub Enqueue(source As UrlSource)
     End Sub
     Public Sub StopPreview()
-    End Sub
-End Class
-
-'== PreviewableResult
-Public Class PreviewableResult
-    Inherits SearchResult
-    Public Overrides ReadOnly Property CanPreview As Boolean = True
-    Public Overrides ReadOnly Property CanPlay As Boolean = True
-    Public Overrides ReadOnly Property CanCopyURL As Boolean = True
-    Public Overrides Sub Preview(owner As IWin32Window)
-    End Sub
-    Public Overrides Sub Play(owner As IWin32Window)
-    End Sub
-    Public Overrides Sub Enqueue(changes As ItemChanges)
-    End Sub
-    Public Overrides Function ResolveUrl(owner As IWin32Window) As String
-        Return Nothing
-    End Function
-    Public Overrides Function GetToolTip() As String
-        Return Nothing
-    End Function
-    Public Overrides ReadOnly Property RawURL As String = Nothing
-    Protected Overrides Sub ConfigureListItem(item As ListViewItem)
-    End Sub
-    Public Host As String
-
-    Public Sub New(url As String)
-    End Sub
-    Public Sub SetName(name As String)
-    End Sub
-    Public Sub DownloadMp3(owner As IWin32Window)
     End Sub
 End Class
 
@@ -173,15 +136,6 @@ Public Class UninstallReason
     Public Sub New(id As String, text As String)
     End Sub
     Public Sub New(id As String, text As String, comments As String)
-    End Sub
-End Class
-
-'== Mp3Info
-Public Class Mp3Info
-    Public IsParsed As Boolean
-    Public Bitrate, Duration As Integer
-    Public Size As Long
-    Public Sub Parse(buffer As Byte(), length As Integer, totalLength As Integer)
     End Sub
 End Class
 
@@ -229,22 +183,4 @@ Public Class ColumnSorter
     Public Function Compare(x As Object, y As Object) As Integer Implements IComparer.Compare
         Return 0
     End Function
-End Class
-
-'== Downloads
-Public Class DownloadHandle
-    Public Sub New(downloader As FileDownloader, owner As IWin32Window)
-    End Sub
-End Class
-Public Class DownloadItem
-    Implements IDisposable
-    Public Name As String
-    Public Exists As Boolean
-    Public Shared Function GetDownloadManagers() As List(Of DownloadItem)
-        Return New List(Of DownloadItem)
-    End Function
-    Public Sub Download(url As String, name As String)
-    End Sub
-    Public Sub Dispose() Implements IDisposable.Dispose
-    End Sub
 End Class
