@@ -94,7 +94,7 @@ Partial Class FullAlbumForm
         '
         resources.ApplyResources(Me.ProviderLink, "lnkProvider")
         Me.ProviderLink.AutoEllipsis = False
-        Me.ProviderLink.LinkColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(102, Byte), Integer), CType(CType(204, Byte), Integer))
+        Me.ProviderLink.LinkColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(102, Byte), Integer), CType(CType(204, Byte), Integer))
         Me.ProviderLink.Name = "lnkProvider"
         Me.ProviderLink.TabStop = True
         '
