@@ -1,0 +1,117 @@
+Imports System.IO
+Imports System.Net
+
+''' <summary>
+''' Jobs that download, run the proxy process or start the program, through the local web
+''' replacement that test.sh starts behind http_proxy.
+''' </summary>
+Public Class ProgramTests
+    Private Shared ReadOnly ProgramFolder As String = AppDomain.CurrentDomain.BaseDirectory
+
+    Private Shared Function FirstResult(engine As Type, query As String) As UrlSource
+        StartProgram()
+        Dim provider = SearchProvider.Create(engine, query, TextTokenizer.RemoveDiacritics(query), TextTokenizer.SplitWords(query), False)
+        provider.Invoke()
+        Assert.False(provider.HasError(), If(provider.GetError() Is Nothing, "", provider.GetError().ToString()))
+        Return provider.Results.Items.OfType(Of UrlSource)().First()
+    End Function
+
+    Private Shared Function StubLog(file As String) As String
+        Dim path = IO.Path.Combine(Environment.GetEnvironmentVariable("GARBEFEN_STUB_LOG"), file)
+        Return If(IO.File.Exists(path), IO.File.ReadAllText(path), String.Empty)
+    End Function
+
+    <Fact>
+    Public Sub DownloadOfAResultWithAResolverWaitsItsDelayAndSavesAPlayableMp3()
+        Dim entry = DirectCast(FirstResult(GetType(FourSharedEngine), "coldplay clocks"), StreamingUrlEntry)
+        Dim url = entry.ResolveUrl()
+        Dim target = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".mp3")
+        Dim download As New FileDownloader(StreamingProxy.ResolveStreamUrl(entry.Name, url), target) With {.StartAfter = entry.IsUnsupportedHost}
+        download.Invoke()
+        Assert.True(download.IsSucceeded(), If(download.GetError() Is Nothing, "", download.GetError().ToString()))
+        Dim info As New Mp3Info()
+        Dim bytes = File.ReadAllBytes(target)
+        info.Parse(bytes, 16384, bytes.Length)
+        Assert.True(info.IsParsed)
+        Assert.Equal(128, info.Bitrate)
+        Assert.Equal(307, info.Duration, 1)
+    End Sub
+
+    <Fact>
+    Public Sub AutomaticDownloadSavesTheSongInTheDownloadsFolderAndReadsItsHeader()
+        Dim song = FirstResult(GetType(DilanDauSearch), "shakira whenever wherever")
+        Threading.SynchronizationContext.SetSynchronizationContext(New Threading.SynchronizationContext())
+        Dim item As New DownloadItem2(song, New List(Of String))
+        Dim completed As New Threading.ManualResetEvent(False)
+        AddHandler item.Completed, Sub() completed.Set()
+        item.Start()
+        Assert.True(completed.WaitOne(60000))
+        Dim deadline = Now.AddSeconds(60)
+        Do While item.Status <> DownloadItem2.DownloadStatus.Ready AndAlso Now < deadline
+            Threading.Thread.Sleep(100)
+        Loop
+        Assert.Equal(DownloadItem2.DownloadStatus.Ready, item.Status)
+        Assert.Equal(192, item.Mp3Info.Bitrate)
+        Assert.Equal(196, item.Mp3Info.Duration, 1)
+        Assert.Equal(Path.GetFullPath(Bootstrap.Settings.DownloadsFolder), Path.GetDirectoryName(item.ActualPath))
+        Assert.True(File.Exists(item.ActualPath))
+    End Sub
+
+    <Fact>
+    Public Sub StreamingProxyServesOneStreamToTwoClientsAndASecondStartLeaves()
+        StartProgram()
+        Using proxy = Process.Start(New ProcessStartInfo("mono", """" & ProgramFolder & "Garbefen.exe"" /Proxy") With {.UseShellExecute = False})
+            Try
+                Dim deadline = Now.AddSeconds(30)
+                Do Until StreamingProxy.IsProxyResponding() OrElse Now > deadline
+                    Threading.Thread.Sleep(200)
+                Loop
+                Assert.True(StreamingProxy.IsProxyResponding())
+                Dim song = FirstResult(GetType(DilanDauSearch), "radiohead creep")
+                Dim url = StreamingProxy.BuildProxyUrl(song.Name, "?type=generic&url=" & Uri.EscapeDataString(song.ResolveUrl()))
+                Dim fetch = Function() New WebClient().DownloadData(url)
+                Dim first = Threading.Tasks.Task.Run(fetch)
+                Dim second = Threading.Tasks.Task.Run(fetch)
+                Assert.True(first.Result.Length > 100000)
+                Assert.Equal(first.Result, second.Result)
+                Using again = Process.Start(New ProcessStartInfo("mono", """" & ProgramFolder & "Garbefen.exe"" /Proxy") With {.UseShellExecute = False})
+                    Assert.True(again.WaitForExit(30000))
+                    Assert.Equal(0, again.ExitCode)
+                End Using
+            Finally
+                proxy.Kill()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ErrorReportReachesTheService()
+        StartProgram()
+        Dim ex = New InvalidOperationException("report me " & Guid.NewGuid().ToString())
+        Bootstrap.Context.SendReport("Error", New Specialized.NameValueCollection From {{"Report", ExceptionFormatter.ToXmlString(ex)}})
+        Dim file = StubLog("service.log").Split(ChrW(10)).Last(Function(l) l.Contains("report=Error")).Split({"-> "}, StringSplitOptions.None).Last().Trim()
+        Assert.Contains(ex.Message, IO.File.ReadAllText(If(Path.IsPathRooted(file), file, Path.Combine(Environment.GetEnvironmentVariable("GARBEFEN_STUB_LOG"), file))))
+    End Sub
+
+    <Fact>
+    Public Sub StartOpensTheMainWindowAndDoesTheStartupWork()
+        Dim home = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
+        Directory.CreateDirectory(home)
+        Dim start As New ProcessStartInfo("mono", """" & ProgramFolder & "Garbefen.exe""") With {.UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True}
+        start.EnvironmentVariables("HOME") = home
+        Using program = Process.Start(start)
+            Try
+                Dim stats = Path.Combine(home, ".local/share/Garbefen/Stats.dat")
+                Dim deadline = Now.AddSeconds(60)
+                Do Until (File.Exists(stats) AndAlso New FileInfo(stats).Length > 0 AndAlso StubLog("service.log").Contains("UpdatesData=AutomaticUpdate")) OrElse Now > deadline OrElse program.HasExited
+                    Threading.Thread.Sleep(250)
+                Loop
+                Assert.False(program.HasExited, program.StandardError.ReadToEnd() & program.StandardOutput.ReadToEnd())
+                Assert.Contains(vbTab & "Started" & vbTab, File.ReadAllText(stats))
+                Assert.Contains("UpdatesData=AutomaticUpdate", StubLog("service.log"))
+            Finally
+                If Not program.HasExited Then program.Kill()
+            End Try
+        End Using
+    End Sub
+End Class
