@@ -27,7 +27,8 @@ Public Class ProgressDialog
     End Sub
 
     Public Sub HideDialog()
-        Me.Hide()
+        ' Close, not Hide: under Mono a modal loop ended by Hide leaves the owner disabled.
+        Me.Close()
     End Sub
 
 End Class
