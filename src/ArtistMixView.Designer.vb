@@ -122,7 +122,7 @@ Partial Class ArtistMixView
         '
         resources.ApplyResources(Me.OtherVersionLink, "lnkOtherVersion")
         Me.OtherVersionLink.AutoSize = False
-        Me.OtherVersionLink.LinkColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(102, Byte), Integer), CType(CType(204, Byte), Integer))
+        Me.OtherVersionLink.LinkColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(102, Byte), Integer), CType(CType(204, Byte), Integer))
         Me.OtherVersionLink.Name = "lnkOtherVersion"
         Me.OtherVersionLink.TabStop = True
         '

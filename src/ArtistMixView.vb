@@ -49,6 +49,7 @@ Partial Public Class ArtistMixView
                     Me._hasPlayed = True
                     ' Entering Playing requires _currentTrack to be set.
                     Me.HostLabel.Text = Me._currentTrack.Source.Host.Replace("www.", String.Empty)
+                    Me.HostLabel.Visible = True
                     Me.OtherVersionLink.Visible = True
                 Case PlaybackState.Paused
                     Me.UserStatusLabel.Text = StringResources.ArtistSearchPaused()
