@@ -45,19 +45,19 @@ Public Class Album
     End Property
 
     ''' <summary>
-    ''' The page holds &lt;span id="artist"&gt;, &lt;span id="title"&gt;, optionally
-    ''' &lt;img id="cover" src="..."&gt; and &lt;pre id="nfo"&gt;, and one &lt;div class="mirror"&gt;
+    ''' The page holds &lt;span class="artist"&gt;, &lt;span class="album"&gt;, optionally
+    ''' &lt;img id="cover" src="..."&gt; and &lt;pre class="nfo"&gt;, and one &lt;li class="mirror"&gt;
     ''' per mirror.
     ''' </summary>
     Private Sub ReadPage()
         Dim page As New ExtractedValue(Http.GetString(Url, False, "iso-8859-1"))
-        Artist = Http.GetStringWithoutEntites(page.GetBetween("<span id=""artist"">", "</span>", False))
-        Title = Http.GetStringWithoutEntites(page.GetBetween("<span id=""title"">", "</span>", False))
+        Artist = Http.GetStringWithoutEntites(page.GetBetween("<span class=""artist"">", "</span>", False))
+        Title = Http.GetStringWithoutEntites(page.GetBetween("<span class=""album"">", "</span>", False))
         ImageUrl = Http.GetStringWithoutEntites(page.GetBetween("<img id=""cover"" src=""", """", True))
-        Nfo = Http.GetStringWithoutEntites(page.GetBetween("<pre id=""nfo"">", "</pre>", True))
+        Nfo = Http.GetStringWithoutEntites(page.GetBetween("<pre class=""nfo"">", "</pre>", True))
         ' The description box needs CRLF line breaks.
         If Nfo IsNot Nothing Then Nfo = Regex.Replace(Nfo, "\r?\n", vbCrLf)
-        _downloadLocations = New HtmlChunker(page, "<div class=""mirror"">", "</div>").Select(Function(mirror) New DownloadLocation(mirror)).ToList()
+        _downloadLocations = New HtmlChunker(page, "<li class=""mirror""", "</li>").Select(Function(mirror) New DownloadLocation(mirror)).ToList()
     End Sub
 
     ''' <summary>The row AlbumsSearchView lists: the album's name with the "album" image.</summary>
@@ -93,8 +93,8 @@ Public Class Album
 End Class
 
 ''' <summary>
-''' One mirror on an album's page: &lt;a href=".../download.php?Id={Id}"&gt;{host}&lt;/a&gt;, one link
-''' to download{N}.php?Id={Id} for each further part, and "Password: &lt;b&gt;{password}&lt;/b&gt;"
+''' One mirror on an album's page: its &lt;span class="name"&gt;, a link to download.php?Id={Id},
+''' one link to download{N}.php?Id={Id} for each further part, and &lt;span class="password"&gt;
 ''' when the archive has one.
 ''' </summary>
 Public Class DownloadLocation
@@ -103,9 +103,9 @@ Public Class DownloadLocation
 
     Public Sub New(mirror As ExtractedValue)
         Id = mirror.GetBetween("download.php?Id=", """", False)
-        DisplayName = Http.GetStringWithoutEntites(mirror.GetBetween(""">", "</a>", False))
+        DisplayName = Http.GetStringWithoutEntites(mirror.GetBetween("<span class=""name"">", "</span>", False))
         PartCount = Regex.Matches(mirror, "\.php\?Id=").Count
-        Password = Http.GetStringWithoutEntites(mirror.GetBetween("Password: <b>", "</b>", True))
+        Password = Http.GetStringWithoutEntites(mirror.GetBetween("<span class=""password"">", "</span>", True))
     End Sub
 
     ''' <summary>

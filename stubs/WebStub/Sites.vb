@@ -245,7 +245,7 @@ Public Module Sites
         If r.Path = "/index.php" OrElse r.Path = "/" Then
             Dim q = r.Q("search")
             Return AlbumPage(q & " - Free-Albums.net", "<table class=""results"">" & String.Join(vbLf, Match(q, Albums, Function(a) a.Words).Select(Function(a) _
-                "<tr><td bgcolor=""#FFFFFF""><a href=""http://free-albums.net/album/" & a.Id & "/" & AlbumSlug(a) & ".html"">" & Enc(a.Artist & " - " & a.Title) & "</a> (" & a.Year & ")</td><td bgcolor=""#FFFFFF"">" & a.Tracks.Count & " tracks</td></tr>")) & "</table>")
+                "<tr><td bgcolor=""#FFFFFF""><a href=""http://free-albums.net/album/" & a.Id & "/" & Uri.EscapeDataString(a.Artist.Replace(" ", "_") & "-" & a.Title.Replace(" ", "_")) & ".html"">" & Enc(a.Artist & " - " & a.Title) & "</a> (" & a.Year & ")</td><td bgcolor=""#FFFFFF"">" & a.Tracks.Count & " tracks</td></tr>")) & "</table>")
         End If
         If r.Path.StartsWith("/album/") AndAlso p.Length > 2 Then
             Dim a = Albums.FirstOrDefault(Function(x) x.Id = IdOf(p(2)))

@@ -20,7 +20,6 @@ Public Class JobTests
         Dim results = Search("daft punk one more time")
         Dim engines = results.Select(Function(r) r.SearchEngine.GetType()).Distinct().ToList()
         Assert.Contains(GetType(DilanDauSearch), engines)
-        Assert.Contains(GetType(TinySongSearch), engines)
         Assert.Contains(GetType(YouTubeSearch), engines)
         Assert.True(engines.Count >= 8, String.Join(", ", engines))
         Dim prosto = results.OfType(Of UrlSource).First(Function(r) TypeOf r.SearchEngine Is ProstoPleerSearch)
@@ -38,6 +37,39 @@ Public Class JobTests
         Finally
             Bootstrap.Settings("Disable-DilanDau.com-7") = Nothing
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub TinySongJoinsWhenFewResultsMatch()
+        StartProgram()
+        Dim others = {"BeeMp3-1", "4shared-12", "GoEar.com-6", "ProstoPleer.com-2", "SocBay-5", "Soso.com-3", "Audiodump.com-4", "Wrzuta.pl-4"}
+        For Each id In others
+            Bootstrap.Settings("Disable-" & id) = True
+        Next
+        Try
+            Dim tiny = Search("madonna like a prayer").OfType(Of GroovesharkSearchTrack)().First()
+            Assert.Equal("tinysong.com", tiny.Host)
+            Assert.StartsWith("http://127.0.0.1:8083/", tiny.RawURL)
+            Assert.Contains("type=grooveshark", tiny.RawURL)
+        Finally
+            For Each id In others
+                Bootstrap.Settings("Disable-" & id) = Nothing
+            Next
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AlbumSearchListsTheAlbumWithItsMirrorsAndResolvesAPart()
+        StartProgram()
+        Dim search As New AlbumSearch("daft punk discovery")
+        RunToCompletion(search)
+        Dim album = search.Albums.First()
+        Assert.True(album.IsTrusted)
+        Assert.Equal("Daft Punk - Discovery", album.FullName)
+        Dim mirror = album.DownloadLocations.First()
+        Assert.Equal(2, mirror.PartCount)
+        Assert.False(String.IsNullOrEmpty(mirror.Password))
+        Assert.StartsWith("http://files.", DownloadLocation.ResolveDownloadUrl("http://free-albums.net/download2.php?Id=" & mirror.Id))
     End Sub
 
     <Fact>

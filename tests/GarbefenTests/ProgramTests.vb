@@ -6,7 +6,7 @@ Imports System.Net
 ''' replacement that test.sh starts behind http_proxy.
 ''' </summary>
 Public Class ProgramTests
-    Private Shared ReadOnly ProgramFolder As String = AppDomain.CurrentDomain.BaseDirectory
+    Private Shared ReadOnly Program As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Garbefen.exe")
 
     Private Shared Function FirstResult(engine As Type, query As String) As UrlSource
         StartProgram()
@@ -60,7 +60,7 @@ Public Class ProgramTests
     <Fact>
     Public Sub StreamingProxyServesOneStreamToTwoClientsAndASecondStartLeaves()
         StartProgram()
-        Using proxy = Process.Start(New ProcessStartInfo("mono", """" & ProgramFolder & "Garbefen.exe"" /Proxy") With {.UseShellExecute = False})
+        Using proxy = Process.Start(New ProcessStartInfo("mono", """" & Program & """ /Proxy") With {.UseShellExecute = False})
             Try
                 Dim deadline = Now.AddSeconds(30)
                 Do Until StreamingProxy.IsProxyResponding() OrElse Now > deadline
@@ -74,7 +74,7 @@ Public Class ProgramTests
                 Dim second = Threading.Tasks.Task.Run(fetch)
                 Assert.True(first.Result.Length > 100000)
                 Assert.Equal(first.Result, second.Result)
-                Using again = Process.Start(New ProcessStartInfo("mono", """" & ProgramFolder & "Garbefen.exe"" /Proxy") With {.UseShellExecute = False})
+                Using again = Process.Start(New ProcessStartInfo("mono", """" & Program & """ /Proxy") With {.UseShellExecute = False})
                     Assert.True(again.WaitForExit(30000))
                     Assert.Equal(0, again.ExitCode)
                 End Using
@@ -97,7 +97,7 @@ Public Class ProgramTests
     Public Sub StartOpensTheMainWindowAndDoesTheStartupWork()
         Dim home = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
         Directory.CreateDirectory(home)
-        Dim start As New ProcessStartInfo("mono", """" & ProgramFolder & "Garbefen.exe""") With {.UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True}
+        Dim start As New ProcessStartInfo("mono", """" & Program & """") With {.UseShellExecute = False}
         start.EnvironmentVariables("HOME") = home
         Using program = Process.Start(start)
             Try
@@ -106,7 +106,7 @@ Public Class ProgramTests
                 Do Until (File.Exists(stats) AndAlso New FileInfo(stats).Length > 0 AndAlso StubLog("service.log").Contains("UpdatesData=AutomaticUpdate")) OrElse Now > deadline OrElse program.HasExited
                     Threading.Thread.Sleep(250)
                 Loop
-                Assert.False(program.HasExited, program.StandardError.ReadToEnd() & program.StandardOutput.ReadToEnd())
+                Assert.False(program.HasExited)
                 Assert.Contains(vbTab & "Started" & vbTab, File.ReadAllText(stats))
                 Assert.Contains("UpdatesData=AutomaticUpdate", StubLog("service.log"))
             Finally
