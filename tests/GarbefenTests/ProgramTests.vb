@@ -58,6 +58,28 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
+    Public Sub YouTubeLinkConvertsToMp3WithFFmpeg()
+        StartProgram()
+        Dim query = "stromae alors on danse"
+        Dim provider = SearchProvider.Create(GetType(YouTubeSearch), query, query, TextTokenizer.SplitWords(query), False)
+        provider.Invoke()
+        Dim video As New PreviewableResult(provider.Results.Items.First().RawURL)
+        Assert.StartsWith("http://", video.Host)
+        ' Where an installation keeps ffmpeg: the program's data folder.
+        Dim ffmpeg = Path.Combine(Bootstrap.Settings.UserLocalAppData.Replace("\", "/"), "ffmpeg.exe")
+        If Not File.Exists(ffmpeg) Then Process.Start("ln", "-s /usr/bin/ffmpeg """ & ffmpeg & """").WaitForExit()
+        Dim target = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".mp3")
+        Dim conversion As New Mp3ConversionTask(video, target)
+        conversion.Invoke()
+        Assert.True(conversion.IsSucceeded(), If(conversion.GetError() Is Nothing, "", conversion.GetError().ToString()))
+        Dim bytes = File.ReadAllBytes(target)
+        Dim info As New Mp3Info()
+        info.Parse(bytes, 16384, bytes.Length)
+        Assert.True(info.IsParsed)
+        Assert.Equal(192, info.Bitrate)
+    End Sub
+
+    <Fact>
     Public Sub StreamingProxyServesOneStreamToTwoClientsAndASecondStartLeaves()
         StartProgram()
         Using proxy = Process.Start(New ProcessStartInfo("mono", """" & Program & """ /Proxy") With {.UseShellExecute = False})
@@ -79,7 +101,8 @@ Public Class ProgramTests
                     Assert.Equal(0, again.ExitCode)
                 End Using
             Finally
-                proxy.Kill()
+                ' A proxy that another test's start left running answers instead; this one then leaves.
+                If Not proxy.HasExited Then proxy.Kill()
             End Try
         End Using
     End Sub
