@@ -63,6 +63,17 @@ Public Class ApplicationInfo
         Return Post("report", kind, values)
     End Function
 
+    ''' <summary>
+    ''' Sends a report under a progress dialog owned by the given window; says so when it fails.
+    ''' True when it was sent.
+    ''' </summary>
+    Public Function SendReport(kind As String, values As NameValueCollection, owner As Form) As Boolean
+        Dim operation = New FunctionOperation(Of ProtocolResponse)(Function(progress) SendReport(kind, values))
+        ProgressDialog.ShowProgress(UpdateStrings.FeedbackSending, operation, owner)
+        If operation.HasError() Then MessageBox.Show(owner, UpdateStrings.FeedbackError, owner.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+        Return operation.IsSucceeded()
+    End Function
+
     Private Function Post(action As String, name As String, values As NameValueCollection) As ProtocolResponse
         Dim all As New NameValueCollection(values) From {{"Version", Version.ToString()}, {"ID", ID}, {"Product", ApplicationName}}
         Using client As New WebClient()

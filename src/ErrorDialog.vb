@@ -97,13 +97,7 @@ Public Class ErrorDialog
 
         Dim values As New NameValueCollection From {{"Kind", _kind.ToString()}, {"Email", email}, {"Text", FeedbackTextBox.Text}, {"Details", _details}}
         If survey AndAlso _reason IsNot Nothing Then values.Add("Reason", _reason.ID)
-        Dim operation = New FunctionOperation(Of ProtocolResponse)(Function(progress) _app.SendReport("Feedback", values))
-        ProgressDialog.ShowProgress(UpdateStrings.FeedbackSending, operation, Me)
-        If operation.IsFailed() Then Return
-        If operation.HasError() Then
-            MessageBox.Show(Me, UpdateStrings.FeedbackError, Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
-            Return
-        End If
+        If Not _app.SendReport("Feedback", values, Me) Then Return
         _sent = True
         Close()
     End Sub

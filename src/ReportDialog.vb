@@ -25,14 +25,7 @@ Public Class ReportDialog
         Dim values As New NameValueCollection From {{"Text", ErrorTextLabel.Text}, {"Comments", CommentBox.Text}}
         ' A message report (ShowMessageReport) has no exception: its text is the whole report.
         If _exception IsNot Nothing Then values.Add("Report", ExceptionFormatter.ToXmlString(_exception))
-        Dim operation = New FunctionOperation(Of ProtocolResponse)(Function(progress) _app.SendReport("Error", values))
-        ProgressDialog.ShowProgress(UpdateStrings.FeedbackSending, operation, Me)
-        If operation.IsFailed() Then Return
-        If operation.HasError() Then
-            MessageBox.Show(Me, UpdateStrings.FeedbackError, Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
-            Return
-        End If
-        Close()
+        If _app.SendReport("Error", values, Me) Then Close()
     End Sub
 
     Private Sub ReportDialog_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
