@@ -14,6 +14,8 @@ export DOTNET_CLI_HOME="$HOME" NUGET_PACKAGES="${NUGET_PACKAGES:-$HOME/.nuget/pa
 export HOME="$(mktemp -d)" MONO_IOMAP=all GARBEFEN_STUB_LOG="$(mktemp -d)" GARBEFEN_DESKTOP_LOG="$(mktemp -d)/desktop.log"
 mono stubs/WebStub/bin/Release/net48/WebStub.exe 18080 --latest-version 99.0.0.0 > "$GARBEFEN_STUB_LOG/server.out" 2>&1 &
 STUB=$!
-trap 'kill $STUB 2>/dev/null; pkill -f "Garbefen.exe /Proxy" 2>/dev/null || true' EXIT
+# On exit, end the stub and what this run started that is still running (the program's proxies),
+# known by this run's own GARBEFEN_STUB_LOG in their environment.
+trap 'kill $STUB $(grep -lzx "GARBEFEN_STUB_LOG=$GARBEFEN_STUB_LOG" /proc/[0-9]*/environ 2>/dev/null | cut -d/ -f3) 2>/dev/null || true' EXIT
 export http_proxy=http://127.0.0.1:18080 no_proxy=127.0.0.1,localhost
 xvfb-run -a dotnet test tests/GarbefenTests --no-build -nologo

@@ -265,6 +265,7 @@ Public Class StreamCache
                 writer.WriteLine("X-Original-Download-Speed: " & (BytesInCache / (EndDate - StartDate).TotalSeconds).ToString("0"))
             End If
             writer.WriteLine("Content-Type: " & ContentType)
+            writer.WriteLine("Connection: close")
 
             writer.WriteLine()
 

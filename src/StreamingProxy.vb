@@ -159,10 +159,14 @@ Public Class StreamingProxy
                 writer.WriteLine("HTTP/1.1 200 OK")
                 writer.WriteLine("Content-Length: " & "garbefen-streaming-proxy-ok".Length)
                 writer.WriteLine("Content-Type: text/plain")
+                writer.WriteLine("Connection: close")
                 writer.WriteLine()
                 writer.Write("garbefen-streaming-proxy-ok")
                 writer.Close()
                 client.Close()
+                SyncLock startStopLock
+                    If Not downloadCache.Any Then cacheCleanupTimer.Start()
+                End SyncLock
                 Return
             End If
 

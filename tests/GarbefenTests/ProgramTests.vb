@@ -88,7 +88,7 @@ Public Class ProgramTests
                 Do Until StreamingProxy.IsProxyResponding() OrElse Now > deadline
                     Threading.Thread.Sleep(200)
                 Loop
-                Assert.True(StreamingProxy.IsProxyResponding())
+                Assert.True(Enumerable.Range(1, 2000).All(Function(i) StreamingProxy.IsProxyResponding()), "a check in a row failed")
                 Dim song = FirstResult(GetType(DilanDauSearch), "radiohead creep")
                 Dim url = StreamingProxy.BuildProxyUrl(song.Name, "?type=generic&url=" & Uri.EscapeDataString(song.ResolveUrl()))
                 Dim fetch = Function() New WebClient().DownloadData(url)
