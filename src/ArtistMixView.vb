@@ -486,7 +486,7 @@ Partial Public Class ArtistMixView
     Private Sub ResumeButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ResumeButton.Click
         Me.PauseButton.Visible = True
         Me.ResumeButton.Visible = False
-        Me.CurrentState = PlaybackState.Playing
+        Me.CurrentState = If(Me._currentTrack Is Nothing, PlaybackState.Idle, PlaybackState.Playing)
         Me._player.controls.play()
         Me.PauseButton.Focus()
     End Sub
