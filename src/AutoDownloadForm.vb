@@ -622,6 +622,8 @@ Public Class AutoDownloadForm
     End Sub
 
     Private Sub DownloadList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DownloadList.SelectedIndexChanged
+        ' Mono raises this when a failed download's row is removed, which can leave the list empty.
+        If Me.DownloadList.Items.Count = 0 Then Return
         If Me.DownloadList.SelectedItems.Count <> 1 Then
             ' the last item if none is selected
             Me.displayedDownload = CType(Me.DownloadList.Items(Me.DownloadList.Items.Count - 1).Tag, DownloadItem2)

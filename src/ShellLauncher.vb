@@ -16,7 +16,11 @@ Partial Public Class ShellLauncher
     End Sub
 
     Shared Sub StartProcess(ByVal link As String)
-        Process.Start(link)
+        Try
+            Process.Start(link)
+        Catch ex As Exception
+            Process.Start("explorer.exe", """" & link & """")
+        End Try
     End Sub
 
 
