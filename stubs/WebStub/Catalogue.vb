@@ -5,7 +5,7 @@ Imports System.Text
 Imports System.Xml.Linq
 
 Public Class Song
-    Public Id, Length, Bitrate As Integer
+    Public Id, Length, Bitrate, Fails As Integer
     Public Artist, Title, Album, Year As String
     Public Words As String()
 
@@ -58,7 +58,7 @@ Public Module Catalogue
         Dim x = XDocument.Load(file).Root
         For Each e In x.Elements("song")
             Dim s As New Song With {.Id = CInt(e.@id), .Artist = e.@artist, .Title = e.@title, .Album = e.@album,
-                                    .Year = e.@year, .Length = CInt(e.@length), .Bitrate = CInt(e.@bitrate)}
+                                    .Year = e.@year, .Length = CInt(e.@length), .Bitrate = CInt(e.@bitrate), .Fails = CInt(Val(e.@fails))}
             s.Words = Fold(s.Artist & " " & s.Title & " " & s.Album)
             Songs.Add(s)
         Next

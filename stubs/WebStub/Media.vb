@@ -32,6 +32,7 @@ Public Module Media
     End Function
 
     Public Function Mp3Resp(s As Song) As Resp
+        If s.Fails <> 0 Then Return Resp.Text(s.Fails, "WebStub: " & s.Name & " fails with " & s.Fails)
         Dim r = Resp.Bytes(Mp3(s), "audio/mpeg")
         r.Headers.Add("Content-Disposition: attachment; filename=""" & s.Slug & ".mp3""")
         Return r

@@ -336,6 +336,7 @@ Public Module Server
             Case 416 : Return "Requested Range Not Satisfiable"
             Case 500 : Return "Internal Server Error"
             Case 501 : Return "Not Implemented"
+            Case 503 : Return "Service Unavailable"
             Case Else : Return "Bad Gateway"
         End Select
     End Function

@@ -58,6 +58,34 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
+    Public Sub AutomaticDownloadMovesToTheNextResultWhenTheBestOnesMediaFails()
+        StartProgram()
+        ' The catalogue's "Stromae - Papaoutai" ranks first for "stromae" and answers 503 on every site.
+        Dim form As AutoDownloadForm = Nothing
+        Dim ui As New Threading.Thread(Sub()
+                                           AutoDownloadForm.Open("stromae", Nothing)
+                                           form = Windows.Forms.Application.OpenForms.OfType(Of AutoDownloadForm)().Single()
+                                           Windows.Forms.Application.Run(form)
+                                       End Sub)
+        ui.SetApartmentState(Threading.ApartmentState.STA)
+        ui.Start()
+        Dim shown = Function() CStr(form.Invoke(Function() String.Join("|", form.StatusLabel.Text, form.FileInfoGroup.Text, form.BitrateEdit.Text, form.DurationEdit.Text, form.HostEdit.Text)))
+        Dim deadline = Now.AddSeconds(90)
+        Do Until (form IsNot Nothing AndAlso form.IsHandleCreated AndAlso shown().StartsWith(StringResources.DownloadFinished)) OrElse Now > deadline
+            Threading.Thread.Sleep(250)
+        Loop
+        Try
+            Assert.Contains("papaoutai.mp3 -> 503", StubLog("requests.log"))
+            Assert.StartsWith(StringResources.DownloadFinished & "|Stromae - Alors on danse|128 kbps|00:03:26|media.", shown())
+            Dim download = DirectCast(form.Invoke(Function() form.DownloadList.Items(0).Tag), DownloadItem2)
+            Assert.True(File.Exists(download.ActualPath))
+        Finally
+            form.Invoke(Sub() form.Close())
+            ui.Join(30000)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub YouTubeLinkConvertsToMp3WithFFmpeg()
         StartProgram()
         Dim query = "stromae alors on danse"
