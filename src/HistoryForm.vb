@@ -155,15 +155,14 @@ Public Class HistoryForm
         Dim link As Uri = Nothing
         If Uri.TryCreate(query, UriKind.Absolute, link) AndAlso link.Scheme = Uri.UriSchemeHttp Then
             If link.Host.EndsWith("youtube.com") AndAlso link.AbsolutePath = "/watch" Then
-                Dim video As New PreviewableResult(query)
-                SearchResult.SetSearchEngine(video, New YouTubeSearch())
-                ' The link is the query itself, so it is not marked as a partial match.
-                video.HasNoQueryMatch = True
-                Dim results As New LibraryCollection()
-                results.Add(video)
                 Dim videoView As New SongsSearchView(Nothing, Me.Changes)
                 Me.ShowView(videoView)
-                videoView.LoadResults(results)
+                Dim listing As New FunctionOperation(Of LibraryCollection)(Function(op) ListVideoLink(query))
+                listing.AddCompleted(Sub(op)
+                                         If listing.HasError() Then Bootstrap.Context.AnonymousReportingManager.ReportError(StringResources.GetSongFullUrlError, listing.GetError(), Me)
+                                         If listing.IsSucceeded() Then videoView.LoadResults(listing.GetResult())
+                                     End Sub)
+                listing.StartOnCurrentContext()
             Else
                 Call New WebFileEntry(query).Preview(Me)
             End If
@@ -186,6 +185,18 @@ Public Class HistoryForm
             operation.StartOnCurrentContext()
         End If
     End Sub
+
+    ''' <summary>
+    ''' A YouTube link lists as its only result, named after its watch page's title (the link itself
+    ''' where there is none) and scored against that name, so it is a full match.
+    ''' </summary>
+    Friend Shared Function ListVideoLink(ByVal link As String) As LibraryCollection
+        Dim video As New PreviewableResult(link)
+        video.SetName(If(Http.GetStringWithoutEntites(HtmlSlicer.GetBetween(Http.GetString(link, False, "UTF-8"), "<title>", " - YouTube</title>", True)), link))
+        Dim engine = SearchProvider.Create(GetType(YouTubeSearch), video.Name, TextTokenizer.RemoveDiacritics(video.Name), TextTokenizer.SplitWords(video.Name), False)
+        engine.Add(video, False)
+        Return engine.Results
+    End Function
 
     Private Sub OnSongsValueChanged(ByVal session As SearchSession, ByVal view As SongsSearchView, ByVal value As Object)
         ' A replaced session may still report engines that were already running.

@@ -12,6 +12,12 @@ Public Class SaveDialogHelper
     Public Shared Function ShowSaveDialog(ByVal defaultName As String, ByRef savePath As String,
                                           ByVal filter As String, filterIndex As Integer,
                                           ByVal owner As IWin32Window) As Integer
+        ' "Never ask where to save": straight into the downloads folder, under a name not yet taken.
+        If Settings.NeverAskDownloadLocation Then
+            Settings.EnsureDownloadsFolder()
+            savePath = GetUniqueFilePath(Settings.DownloadsFolder, Path.GetFileNameWithoutExtension(defaultName), Path.GetExtension(defaultName))
+            Return filterIndex
+        End If
         Using dialog As New SaveFileDialog
             ' The dialog reopens until the user picks a new file or confirms overwriting a
             ' writable one. Its properties are set again on every pass.

@@ -151,7 +151,7 @@ Public MustInherit Class SearchResult
             Dim bitrate As Integer = source.Bitrate()
             Dim num As Double
             If (bitrate = 0) Then
-                If (TypeOf SearchEngine Is SosoSearch) Then
+                If (TypeOf SearchEngine Is SosoSearch) AndAlso source.Duration().Ticks <> 0 Then
                     ' Estimate used when the bitrate is missing. For example, an estimate of 192
                     ' adds (192 - 128) / 256 * 1.1 = 0.275.
                     num = source.FileSize() / source.Duration().TotalSeconds / 128 * 96

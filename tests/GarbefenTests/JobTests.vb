@@ -59,6 +59,15 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub YouTubeLinkAsTheQueryListsOneNamedDownloadableVideo()
+        StartProgram()
+        Dim video = DirectCast(HistoryForm.ListVideoLink("http://www.youtube.com/watch?v=GbF00000021").Items.Single(), PreviewableResult)
+        Assert.Equal("Michael Jackson - Billie Jean", video.Name)
+        Assert.True(video.HasNoQueryMatch)
+        Assert.StartsWith("http://", video.Host)
+    End Sub
+
+    <Fact>
     Public Sub AlbumSearchListsTheAlbumWithItsMirrorsAndResolvesAPart()
         StartProgram()
         Dim search As New AlbumSearch("daft punk discovery")

@@ -86,6 +86,30 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
+    Public Sub DownloadWithNeverAskSavesIntoTheDownloadsFolderUnderAFreeName()
+        Dim song = FirstResult(GetType(DilanDauSearch), "coldplay yellow")
+        Bootstrap.Settings.NeverAskDownloadLocation = True
+        Bootstrap.Settings.AutoCloseDownloadWindow = True
+        Try
+            Dim folder = Bootstrap.Settings.DownloadsFolder
+            Dim before = If(Directory.Exists(folder), Directory.GetFiles(folder), New String() {})
+            Dim download As New Threading.Thread(Sub()
+                                                     song.Download(Nothing)
+                                                     song.Download(Nothing)
+                                                 End Sub)
+            download.SetApartmentState(Threading.ApartmentState.STA)
+            download.Start()
+            Assert.True(download.Join(60000), "the downloads waited for a dialog")
+            Dim saved = Directory.GetFiles(folder).Except(before).ToList()
+            Assert.Equal(2, saved.Count)
+            Assert.All(saved, Sub(f) Assert.StartsWith("Coldplay - Yellow", Path.GetFileName(f)))
+            Assert.All(saved, Sub(f) Assert.True(New FileInfo(f).Length > 100000))
+        Finally
+            Bootstrap.Settings.NeverAskDownloadLocation = False
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub YouTubeLinkConvertsToMp3WithFFmpeg()
         StartProgram()
         Dim query = "stromae alors on danse"

@@ -1,8 +1,8 @@
 ''' <summary>The rules the searches rest on: words, relevance, strict matching, blocked hosts, the service's replies.</summary>
 Public Class TextRulesTests
-    Private Shared Function Scored(name As String, query As String, Optional duration As Integer = 200, Optional bitrate As Integer = 128, Optional strict As Boolean = False) As SearchProvider
+    Private Shared Function Scored(name As String, query As String, Optional duration As Integer = 200, Optional bitrate As Integer = 128, Optional strict As Boolean = False, Optional engine As Type = Nothing) As SearchProvider
         StartProgram()
-        Dim provider = SearchProvider.Create(GetType(DilanDauSearch), query, TextTokenizer.RemoveDiacritics(query), TextTokenizer.SplitWords(query), strict)
+        Dim provider = SearchProvider.Create(If(engine, GetType(DilanDauSearch)), query, TextTokenizer.RemoveDiacritics(query), TextTokenizer.SplitWords(query), strict)
         provider.Add(New UrlSource("http://media.example.net/a.mp3") With {.Name = name, .Duration = TimeSpan.FromSeconds(duration), .Bitrate = bitrate}, True)
         Return provider
     End Function
@@ -25,6 +25,12 @@ Public Class TextRulesTests
         Assert.True(full.Relevance > remix.Relevance)
         Assert.Equal(40, full.Relevance - tooShort.Relevance, 3)
         Assert.Equal(40, full.Relevance - poor.Relevance, 3)
+    End Sub
+
+    <Fact>
+    Public Sub SosoResultWithoutDurationOrBitrateIsRankedByTheWordRules()
+        Dim soso = Function(name As String) Scored(name, "radiohed creep", duration:=0, bitrate:=0, engine:=GetType(SosoSearch)).Results.Items.Single().Relevance
+        Assert.Equal(42, soso("Radiohed - Creep") - soso("Radiohead - Creep"), 3)
     End Sub
 
     <Fact>
