@@ -119,6 +119,8 @@ Public MustInherit Class RegistrySettings
         ' A new token lets other instances see that this one saved.
         ActiveSettingsInstance = New Random().Next(1, Integer.MaxValue)
         Item("ActiveSettingsInstance") = ActiveSettingsInstance
+        ' Written to disk now, so that a process started next reads these values.
+        _RegKey.Flush()
     End Sub
 
     Public Sub LoadSettings()

@@ -174,14 +174,14 @@ Partial Public Class SettingsForm
 
         ' Change if the current language is different than the one stored.
         If _PrevLanguageIndex <> LanguagesComboBox.SelectedIndex Then
-            ' Save runs before Process.Start so the new instance starts in the new language. This
-            ' method keeps running after the main form is told to close, so the download manager
-            ' and log settings below are still applied and saved.
+            ' Save runs before Process.Start so the new instance starts in the new language. The
+            ' main form closes once this dialog has returned (Mono ignores closing the owner of an
+            ' open modal dialog), so the download manager and log settings below are still saved.
             Bootstrap.Settings.Language = LanguageCodes(LanguagesComboBox.SelectedIndex)
             Bootstrap.Settings.SaveSettings(True)
             Process.Start(Application.ExecutablePath)
 
-            My.Application.MainForm.Close()
+            My.Application.MainForm.BeginInvoke(New MethodInvoker(AddressOf My.Application.MainForm.Close))
         End If
 
         ' Index 0 is always the "none" entry, which is stored as Nothing.

@@ -96,6 +96,8 @@ Public Class JobTests
         Bootstrap.Settings.DownloadsFolder = folder
         Bootstrap.Settings.SpellCheck = False
         Bootstrap.Settings.SaveSettings(True)
+        ' A restarted process reads Mono's registry file, so the save (its new token too) is there at once.
+        Assert.Contains(">" & Bootstrap.Settings("ActiveSettingsInstance") & "<", ReadShared(Path.Combine(Environment.GetEnvironmentVariable("HOME"), ".mono/registry/CurrentUser/software/dranotia/garbefen/values.xml")))
         Dim reloaded As New AppSettings()
         Assert.Equal(folder, reloaded.DownloadsFolder)
         Assert.False(reloaded.SpellCheck)
