@@ -54,7 +54,8 @@ Partial Public Class ArtistMixView
                 Case PlaybackState.Paused
                     Me.UserStatusLabel.Text = StringResources.ArtistSearchPaused()
                     useTimer = False
-                    Me.OtherVersionLink.Visible = True
+                    ' Another version of nothing: after "No relevant results" Pause has no track.
+                    Me.OtherVersionLink.Visible = Me._currentTrack IsNot Nothing
                 Case PlaybackState.Idle
                     ' _hasPlayed separates "no more tracks" from "nothing relevant was ever
                     ' found".
