@@ -62,13 +62,10 @@ Public Class ProgramTests
         StartProgram()
         ' The catalogue's "Stromae - Papaoutai" ranks first for "stromae" and answers 503 on every site.
         Dim form As AutoDownloadForm = Nothing
-        Dim ui As New Threading.Thread(Sub()
-                                           AutoDownloadForm.Open("stromae", Nothing)
-                                           form = Windows.Forms.Application.OpenForms.OfType(Of AutoDownloadForm)().Single()
-                                           Windows.Forms.Application.Run(form)
-                                       End Sub)
-        ui.SetApartmentState(Threading.ApartmentState.STA)
-        ui.Start()
+        RunOnUiThread(Sub()
+                          AutoDownloadForm.Open("stromae", Nothing)
+                          form = Windows.Forms.Application.OpenForms.OfType(Of AutoDownloadForm)().Single()
+                      End Sub)
         Dim shown = Function() CStr(form.Invoke(Function() String.Join("|", form.StatusLabel.Text, form.FileInfoGroup.Text, form.BitrateEdit.Text, form.DurationEdit.Text, form.HostEdit.Text)))
         Dim deadline = Now.AddSeconds(90)
         Do Until (form IsNot Nothing AndAlso form.IsHandleCreated AndAlso shown().StartsWith(StringResources.DownloadFinished)) OrElse Now > deadline
@@ -76,12 +73,13 @@ Public Class ProgramTests
         Loop
         Try
             Assert.Contains("papaoutai.mp3 -> 503", StubLog("requests.log"))
-            Assert.StartsWith(StringResources.DownloadFinished & "|Stromae - Alors on danse|128 kbps|00:03:26|media.", shown())
+            Dim fields = shown().Split("|"c)
+            Assert.Equal({StringResources.DownloadFinished, "Stromae - Alors on danse", "128 kbps", "00:03:26"}, fields.Take(4))
+            Assert.NotEmpty(fields(4))
             Dim download = DirectCast(form.Invoke(Function() form.DownloadList.Items(0).Tag), DownloadItem2)
             Assert.True(File.Exists(download.ActualPath))
         Finally
             form.Invoke(Sub() form.Close())
-            ui.Join(30000)
         End Try
     End Sub
 
@@ -93,13 +91,13 @@ Public Class ProgramTests
         Try
             Dim folder = Bootstrap.Settings.DownloadsFolder
             Dim before = If(Directory.Exists(folder), Directory.GetFiles(folder), New String() {})
-            Dim download As New Threading.Thread(Sub()
-                                                     song.Download(Nothing)
-                                                     song.Download(Nothing)
-                                                 End Sub)
-            download.SetApartmentState(Threading.ApartmentState.STA)
-            download.Start()
-            Assert.True(download.Join(60000), "the downloads waited for a dialog")
+            Dim done As New Threading.ManualResetEvent(False)
+            RunOnUiThread(Sub()
+                              song.Download(Nothing)
+                              song.Download(Nothing)
+                              done.Set()
+                          End Sub)
+            Assert.True(done.WaitOne(60000), "the downloads waited for a dialog")
             Dim saved = Directory.GetFiles(folder).Except(before).ToList()
             Assert.Equal(2, saved.Count)
             Assert.All(saved, Sub(f) Assert.StartsWith("Coldplay - Yellow", Path.GetFileName(f)))

@@ -15,6 +15,30 @@ Public Module TestSetup
         End SyncLock
     End Sub
 
+    Private _ui As Windows.Forms.Control
+
+    ''' <summary>
+    ''' Runs an action, without waiting for it, on the one UI thread the tests share: Mono's Windows
+    ''' Forms serves no windows on a second thread once a first one has ended.
+    ''' </summary>
+    Public Sub RunOnUiThread(action As Action)
+        SyncLock GetType(TestSetup)
+            If _ui Is Nothing Then
+                Dim ready As New Threading.ManualResetEvent(False)
+                Dim ui As New Threading.Thread(Sub()
+                                                   _ui = New Windows.Forms.Control()
+                                                   Dim handle = _ui.Handle
+                                                   ready.Set()
+                                                   Windows.Forms.Application.Run()
+                                               End Sub) With {.IsBackground = True}
+                ui.SetApartmentState(Threading.ApartmentState.STA)
+                ui.Start()
+                ready.WaitOne()
+            End If
+        End SyncLock
+        _ui.BeginInvoke(action)
+    End Sub
+
     ''' <summary>Runs an operation on the pool, as the program does, and waits for its Completed.</summary>
     Public Sub RunToCompletion(operation As AsyncOperationBase, Optional onValue As Action(Of Object) = Nothing)
         Dim done As New Threading.ManualResetEvent(False)
