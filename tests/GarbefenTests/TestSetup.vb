@@ -44,7 +44,21 @@ Public Module TestSetup
         Dim done As New Threading.ManualResetEvent(False)
         operation.AddCompleted(Sub(o) done.Set())
         If onValue IsNot Nothing Then operation.AddValueChanged(Sub(v) onValue(v))
-        operation.StartWithContext(New Threading.SynchronizationContext())
+        operation.StartWithContext(New InOrderContext())
         Assert.True(done.WaitOne(120000), "operation did not complete")
     End Sub
+
+    ''' <summary>
+    ''' Runs what is posted at once and one at a time, so Completed comes after every ValueChanged
+    ''' as on the program's UI thread (the plain context queues each on the pool, in no order).
+    ''' </summary>
+    Private Class InOrderContext
+        Inherits Threading.SynchronizationContext
+
+        Public Overrides Sub Post(d As Threading.SendOrPostCallback, state As Object)
+            SyncLock Me
+                d(state)
+            End SyncLock
+        End Sub
+    End Class
 End Module
