@@ -12,6 +12,7 @@ Public Class DidYouMeanControl
     ''' <summary>Drawn above the items when set; read by ShowItems.</summary>
     Public HeaderText As String
     Private _selectedIndex As Integer
+    Private _pressedIndex As Integer
 
     ''' <summary>
     ''' keepControlStyle is True when the choice came from the box (Enter or the attached button), so
@@ -92,12 +93,17 @@ Public Class DidYouMeanControl
     Protected Overrides Sub OnMouseMove(e As MouseEventArgs)
         MyBase.OnMouseMove(e)
         Dim index = IndexAt(e.Y)
-        If index >= 0 AndAlso index <> SelectedIndex Then SelectedIndex = index
+        If Visible AndAlso index >= 0 AndAlso index <> SelectedIndex Then SelectedIndex = index
+    End Sub
+
+    Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+        MyBase.OnMouseDown(e)
+        _pressedIndex = IndexAt(e.Y)
     End Sub
 
     Protected Overrides Sub OnMouseClick(e As MouseEventArgs)
         MyBase.OnMouseClick(e)
-        Dim index = IndexAt(e.Y)
+        Dim index = _pressedIndex
         If index < 0 Then Return
         SelectedIndex = index
         RaiseEvent ItemSelected(index, False)

@@ -83,6 +83,7 @@ Public Class HistoryForm
     Public Sub StartSearch(ByVal query As String, ByVal kind As SortOrder)
         Me.SearchBox.Text = query
         Me.DidYouMeanPanel.CloseItems()
+        Me.DidYouMeanPanel.SelectedIndex = kind
         If kind = SortOrder.Default Then
             AutoDownloadForm.Open(query, Me)
             Return
