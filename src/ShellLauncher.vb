@@ -43,7 +43,9 @@ Partial Public Class ShellLauncher
         If player Is Nothing Then
             OpenFileWithWMP(url)
         Else
-            Dim command = player.Replace("%1", url)
+            ' The link goes in as one quoted argument; its own quotes are percent-encoded, so it
+            ' cannot end that argument and add others.
+            Dim command = player.Replace("""%1""", "%1").Replace("%1", """" & url.Replace("""", "%22") & """")
             Try
                 NativeMethods.RunCommand(command)
             Catch ex As Exception

@@ -68,6 +68,28 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub PlayHandsTheLinkToTheMp3PlayerAsOneArgument()
+        StartProgram()
+        ' The .mp3 handler is the browser stand-in, which logs the arguments it was given.
+        Dim player = CStr(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\IEXPLORE.EXE", String.Empty, Nothing))
+        Microsoft.Win32.Registry.SetValue("HKEY_CLASSES_ROOT\.mp3", String.Empty, "GarbefenTest.mp3")
+        Microsoft.Win32.Registry.SetValue("HKEY_CLASSES_ROOT\GarbefenTest.mp3\Shell\open\Command", String.Empty, """" & player & """ ""%1""")
+        Try
+            Dim song As New UrlSource("http://media.example.net/a.mp3"" /extra ""b.mp3") With {.Name = "Song"}
+            song.Play2(Nothing)
+            Dim log = Environment.GetEnvironmentVariable("GARBEFEN_DESKTOP_LOG")
+            Dim deadline = Now.AddSeconds(20)
+            Do Until (File.Exists(log) AndAlso File.ReadAllText(log).Contains("/extra")) OrElse Now > deadline
+                Threading.Thread.Sleep(100)
+            Loop
+            Assert.Contains("iexplore.exe http://media.example.net/a.mp3%22 /extra %22b.mp3" & vbLf, File.ReadAllText(log))
+        Finally
+            Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree("GarbefenTest.mp3")
+            Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree(".mp3")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AlbumSearchListsTheAlbumWithItsMirrorsAndResolvesAPart()
         StartProgram()
         Dim search As New AlbumSearch("daft punk discovery")
@@ -131,10 +153,16 @@ Public Class JobTests
         Dim stats = Path.Combine(Bootstrap.Settings.UserLocalAppData, "Stats.dat")
         Assert.Contains(vbTab & "TestStat" & vbTab & "1.5" & vbTab & "x", ReadShared(stats))
         Assert.Contains("test line", ReadShared(Bootstrap.LogFilePath))
-        Bootstrap.ClearStats()
-        Bootstrap.ClearLog()
-        Assert.False(File.Exists(stats))
-        Assert.False(File.Exists(Bootstrap.LogFilePath))
+        ' Cleared as Settings clears them: with the log and statistics off.
+        Bootstrap.Settings.EnableLogFile = False
+        Try
+            Bootstrap.ClearStats()
+            Bootstrap.ClearLog()
+            Assert.False(File.Exists(stats))
+            Assert.False(File.Exists(Bootstrap.LogFilePath))
+        Finally
+            Bootstrap.Settings.EnableLogFile = True
+        End Try
     End Sub
 
     Private Shared Function ReadShared(file As String) As String
