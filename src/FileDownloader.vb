@@ -69,9 +69,9 @@ Public Class FileDownloader
         Dim buffer As Byte()
         Dim canRetry As Boolean
         Dim totalRead As Long
-        ' A hidden placeholder holds the target name during the download. It is deleted on close
-        ' and again in Finally, before the move.
-        Dim lockFile As FileStream = File.Create(_filePath, 1024, FileOptions.DeleteOnClose)
+        ' A hidden placeholder holds a free target name during the download. It is deleted on
+        ' close. A file already there stays as it is until a finished download replaces it.
+        Dim lockFile As FileStream = If(File.Exists(_filePath), Nothing, File.Create(_filePath, 1024, FileOptions.DeleteOnClose))
         _tempPath = FileHelpers.CreateTempPathBeside(_filePath)
         Dim readError As Exception
         Dim readThisAttempt As Integer
@@ -81,7 +81,7 @@ Public Class FileDownloader
         Dim succeeded As Boolean
         Dim tempFile As FileStream = File.Create(_tempPath)
         FileHelpers.SetHidden(_tempPath, True)
-        File.SetAttributes(_filePath, FileAttributes.Hidden)
+        If lockFile IsNot Nothing Then File.SetAttributes(_filePath, FileAttributes.Hidden)
         Dim retries As Integer
 
         If StartAfter.HasValue Then
@@ -247,8 +247,8 @@ Public Class FileDownloader
                 response.Close()
             End If
             tempFile.Close()
-            lockFile.Close()
-            File.Delete(_filePath)
+            If lockFile IsNot Nothing Then lockFile.Close()
+            If succeeded OrElse lockFile IsNot Nothing Then File.Delete(_filePath)
             If succeeded Then
                 FileHelpers.MoveFile(_tempPath, _filePath)
             Else

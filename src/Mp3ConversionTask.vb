@@ -25,8 +25,9 @@ Friend Class Mp3ConversionTask
 		Dim mp3Path As String
 		Dim videoPath As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".mpg")
 		mp3Path = FileHelpers.CreateTempPathWithSuffix(Me._destination, ".mp3")
-		output = New FileStream(Me._destination, FileMode.Create, FileAccess.Write, FileShare.None)
-		FileHelpers.SetHidden(Me._destination, True)
+		' A file already there stays as it is until a finished conversion replaces it.
+		output = If(File.Exists(Me._destination), Nothing, New FileStream(Me._destination, FileMode.Create, FileAccess.Write, FileShare.None))
+		If output IsNot Nothing Then FileHelpers.SetHidden(Me._destination, True)
 		succeeded = False
 		Try
 			Dim videoUrl As String = Me._source.Host
@@ -64,8 +65,8 @@ Friend Class Mp3ConversionTask
 			Me.SetProgress(1.0F)
 			succeeded = True
 		Finally
-			output.Close()
-			File.Delete(Me._destination)
+			If output IsNot Nothing Then output.Close()
+			If succeeded OrElse output IsNot Nothing Then File.Delete(Me._destination)
 			File.Delete(videoPath)
 			If succeeded Then
 				FileHelpers.MoveFile(mp3Path, Me._destination)

@@ -26,6 +26,12 @@ Public Class ProgramTests
         Dim entry = DirectCast(FirstResult(GetType(FourSharedEngine), "coldplay clocks"), StreamingUrlEntry)
         Dim url = entry.ResolveUrl()
         Dim target = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".mp3")
+        ' A failed download leaves a file already there as it was; a finished one replaces it.
+        File.WriteAllText(target, "kept")
+        Dim failed As New FileDownloader("http://media.example.net/missing.mp3", target)
+        failed.Invoke()
+        Assert.True(failed.HasError())
+        Assert.Equal("kept", File.ReadAllText(target))
         Dim download As New FileDownloader(StreamingProxy.ResolveStreamUrl(entry.Name, url), target) With {.StartAfter = entry.IsUnsupportedHost}
         download.Invoke()
         Assert.True(download.IsSucceeded(), If(download.GetError() Is Nothing, "", download.GetError().ToString()))
