@@ -7,7 +7,7 @@ Public Class AmazonResolver
 
     ''' <summary>
     ''' Searches Amazon's digital music listing and follows the first media link. It returns the
-    ''' unescaped text from after "&amp;URL=" to the end of that page.
+    ''' unescaped text from after "&amp;URL=" to the end of that page; a page without it throws.
     ''' </summary>
     Public Shared Function ResolveDownloadUrl(ByVal operation As FunctionOperation(Of String), ByVal query As String) As String
         Dim mediaUrl As String
@@ -19,8 +19,7 @@ Public Class AmazonResolver
             Throw CancellationErrors.CanceledError
         End If
         page = Http.GetString(mediaUrl, False, Nothing)
-        Dim urlIndex As Integer = page.IndexOf("&URL=")
-        Dim result = Uri.UnescapeDataString(page.Substring(urlIndex + 5))
+        Dim result = Uri.UnescapeDataString(HtmlSlicer.After(page, "&URL=", False))
         Return result
     End Function
 

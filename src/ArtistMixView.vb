@@ -320,6 +320,7 @@ Partial Public Class ArtistMixView
         Me.SearchEngineLabel.Text = ep.Source.SearchEngine.DisplayName
         Me._currentTrack = ep
         Me._lowQualitySkipped = False
+        Me._actualBitrate = 0
         Me.DownloadButton.Visible = True
         Me.FileNameLabel.Text = ep.Source.Name
         ' Recorded before the URL lookup, so a failed or retried lookup never selects the same
@@ -340,7 +341,7 @@ Partial Public Class ArtistMixView
     Private Sub StartPlayback(ByVal ep As TrackTitle, ByVal url As String)
         Me.UrlLabel.Text = url
         Me.CurrentState = PlaybackState.Starting
-        Me._player.URL = StreamingProxy.ResolveStreamUrl(Me.Name, ep.Source.ResolveUrl())
+        Me._player.URL = StreamingProxy.ResolveStreamUrl(Me.Name, url)
         Me._player.controls.play()
     End Sub
 
@@ -513,13 +514,16 @@ Partial Public Class ArtistMixView
         bitrate = Me._player.network.bitRate
         ' The network bitrate is in bits per second, so 120000 matches the 120 kbps rule in
         ' IsCandidate. Example: 96000 shows "96 kbps" and triggers a switch. It fires once per
-        ' track, since PlayTrack clears _lowQualitySkipped.
+        ' track, since PlayTrack clears _lowQualitySkipped and _actualBitrate.
         If bitrate <> 0 AndAlso bitrate <> Me._actualBitrate Then
             Me._actualBitrate = bitrate
             Me.BitrateLabel.Text = (Me._actualBitrate / 1000).ToString() & " kbps (effettivo)"
             If Me._actualBitrate < 120000 AndAlso Not Me._lowQualitySkipped Then
                 Me._lowQualitySkipped = True
                 Me.TryAnotherVersion()
+                ' A cleared flag means PlayTrack started another version, so this event was the
+                ' old track's.
+                If Not Me._lowQualitySkipped Then Return
             End If
         End If
         If status = WMPPlayState.wmppsBuffering Then

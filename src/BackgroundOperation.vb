@@ -61,9 +61,12 @@ Public MustInherit Class BackgroundOperation
     End Sub
 
     Private Sub OnWorkerFinished(asyncResult As IAsyncResult)
-        ' EndInvoke rethrows an exception from Execute. The state change, the done event and
-        ' Completed below happen only when Execute returned normally.
-        _worker.EndInvoke(asyncResult)
+        ' EndInvoke rethrows an exception from Execute. The run then completes all the same, with
+        ' no result (neither succeeded nor failed), so waiters and Completed are not left hanging.
+        Try
+            _worker.EndInvoke(asyncResult)
+        Catch ex As Exception
+        End Try
         If IsCompleted() Then Return
         _state = OperationState.Completed
         ' Waiters are released before Completed is posted, so a waiter can resume before the

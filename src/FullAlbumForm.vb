@@ -15,7 +15,10 @@ Public Class FullAlbumForm
             Dim request As WebRequest = Http.CreateRequest(imageUrl, False)
             Dim pending As New FunctionOperation(Of Image)(Function()
                                                                Using response As WebResponse = request.GetResponse()
-                                                                   Return Image.FromStream(response.GetResponseStream())
+                                                                   ' The image reads its stream as it is drawn, so it gets a copy that stays open.
+                                                                   Dim data As New IO.MemoryStream()
+                                                                   response.GetResponseStream().CopyTo(data)
+                                                                   Return Image.FromStream(data)
                                                                End Using
                                                            End Function)
             pending.AddCompleted(Sub(operation As FunctionOperation(Of Image))

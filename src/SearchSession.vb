@@ -99,6 +99,8 @@ Public Class SearchSession
 		Me.RaiseValueChanged(Nothing)
 		Me._allDone = New EventWaitHandle(False, EventResetMode.AutoReset)
 		Dim started As Integer = 0
+		' Held as pending while the engines start, so one that finishes first cannot end the run.
+		Interlocked.Increment(Me._pending)
 		For Each engineType As Type In Bootstrap.EngineTypes
 			If Me._excludedEngines.Any(Function(t) engineType.Equals(t)) Then
 				Continue For
@@ -109,7 +111,7 @@ Public Class SearchSession
 				Me.StartEngine(engineType)
 			End If
 		Next
-		If started > 0 Then
+		If Interlocked.Decrement(Me._pending) > 0 AndAlso started > 0 Then
 			Me._allDone.WaitOne()
 		End If
 	End Sub
@@ -132,11 +134,11 @@ Public Class SearchSession
 			results = provider.Results
 			state = If(results.Count <> 0, EngineState.HasResults, EngineState.NoResults)
 			If Not Me.IsFailed() Then
-				Me._resultCount += results.Count
+				Interlocked.Add(Me._resultCount, results.Count)
 				noMatchCount = results.Items.Where(Function(r As SearchResult) r.HasNoQueryMatch).Count()
-				Me._noMatchCount += noMatchCount
+				Interlocked.Add(Me._noMatchCount, noMatchCount)
 				If Not TypeOf provider Is YouTubeSearch Then
-					Me._nonYouTubeNoMatchCount += noMatchCount
+					Interlocked.Add(Me._nonYouTubeNoMatchCount, noMatchCount)
 				End If
 				Me.RaiseValueChanged(results)
 			End If

@@ -73,9 +73,10 @@ Public Class StreamingUrlEntry
     End Function
 
     Protected Overloads Function ResolveUrl(owner As System.Windows.Forms.IWin32Window, clipboardOriented As Boolean) As String
-        ' A direct URL with an unset or passed timeout resolves without showing the progress
-        ' dialog.
+        ' A direct URL with no timeout, or a passed one, resolves without showing the progress
+        ' dialog. A timeout still missing is fixed first, so a first play waits for it too.
         If Me.IsDirectUrl Then
+            FillCustomTimeoutIfMissing()
             If Not Me.customTimeout.HasValue OrElse Me.customTimeout.Value < Date.UtcNow Then
                 Return ResolveUrl()
             End If

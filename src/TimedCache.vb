@@ -2,15 +2,15 @@ Public Class TimedCache(Of T)
 
     Private _value As T
     Private _lastCached As Integer
-    Private _cacheSeconds As Integer
+    Private _cacheMilliseconds As Integer
     Private _getData As Func(Of T)
 
-    Public Sub New(func As Func(Of T), cacheSeconds As Integer)
+    Public Sub New(func As Func(Of T), cacheMilliseconds As Integer)
         If func Is Nothing Then
             Throw New ArgumentNullException("func")
         End If
         _getData = func
-        _cacheSeconds = cacheSeconds
+        _cacheMilliseconds = cacheMilliseconds
     End Sub
 
     Public Sub Refresh()
@@ -25,7 +25,7 @@ Public Class TimedCache(Of T)
         If ticks < _lastCached Then
             Return False
         End If
-        Return (ticks - _lastCached) < _cacheSeconds
+        Return (ticks - _lastCached) < _cacheMilliseconds
     End Function
 
     Public Function GetValue() As T
