@@ -573,7 +573,7 @@ Public Class AutoDownloadForm
         Me.Close()
     End Sub
 
-    Private Sub FullSearchLink_Clicked(ByVal sender As Object, ByVal e As EventArgs) Handles FullSearchLink.LinkClicked
+    Private Sub FullSearchLink_Clicked(ByVal sender As Object, ByVal e As EventArgs)
         Me.ShowMainForm()
     End Sub
 

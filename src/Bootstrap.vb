@@ -93,8 +93,8 @@ Module Bootstrap
     Public Sub WriteLog(ByVal message As String)
         If Not Settings.EnableLogFile Then Return
 
-        ' The log file is opened once, on the first write. The flag is set even if opening fails,
-        ' so later calls return at the null check without retrying.
+        ' The log file is opened on the first write, and again after ClearLog. The flag is set even
+        ' if opening fails, so later calls return at the null check without retrying.
         If Not logInitialized Then
             Try
                 ' FileShare.Read lets other programs read the log while it is held open for
@@ -118,9 +118,9 @@ Module Bootstrap
         If logWriter IsNot Nothing Then
             logWriter.Close()
         End If
-        ' logInitialized stays set, so after a clear WriteLog writes nothing more for the rest of
-        ' the session.
+        ' logInitialized is cleared, so the next WriteLog opens a new log.
         logWriter = Nothing
+        logInitialized = False
         File.Delete(LogFilePath)
     End Sub
 
@@ -136,6 +136,8 @@ Module Bootstrap
             If statsWriter IsNot Nothing Then
                 statsWriter.Close()
                 statsWriter = Nothing
+                ' The next LogStat opens a new Stats.dat.
+                statLockInit = False
                 File.Delete(statsFilePath)
             End If
         End SyncLock
@@ -227,12 +229,15 @@ Module Bootstrap
 
     Public Sub AddRecentItem(ByVal url As String)
 
-        Dim items = CStr(Settings("RecentItems"))
-        If String.IsNullOrEmpty(items) Then items = String.Empty
-        ' New entries go to the front, so the list is newest first. Duplicates are kept here;
-        ' UpdateJumplist trims the list to 30 existing files.
-        items = url & "|" & items
-        Settings("RecentItems") = items
+        ' Under JumplistLock, so a rebuild cannot write back a list read before this entry.
+        SyncLock JumplistLock
+            Dim items = CStr(Settings("RecentItems"))
+            If String.IsNullOrEmpty(items) Then items = String.Empty
+            ' New entries go to the front, so the list is newest first. Duplicates are kept here;
+            ' UpdateJumplist trims the list to 30 existing files.
+            items = url & "|" & items
+            Settings("RecentItems") = items
+        End SyncLock
 
         RefreshJumpList()
     End Sub
@@ -375,9 +380,9 @@ Module Bootstrap
         If Not Settings.HelpImprove AndAlso Not Settings.EnableLogFile Then Return
 
         SyncLock StatLock
-            ' This block runs on the first call only: it rotates the file, opens the writer and
-            ' writes the one-time preference stats. The flag is set even if opening fails, so
-            ' later calls return at the null check.
+            ' This block runs on the first call, and again after ClearStats: it rotates the file,
+            ' opens the writer and writes the one-time preference stats. The flag is set even if
+            ' opening fails, so later calls return at the null check.
             If Not statLockInit Then
                 statsFilePath = Path.Combine(Settings.UserLocalAppData, "Stats.dat")
 

@@ -66,9 +66,8 @@ Public Class ErrorReporter
             Dim bugReportDialog As New ReportDialog(Me, UpdateStrings.ErrorBoxUnexpectedError(), p, CType(args.ExceptionObject, Exception), True)
             bugReportDialog.ShowDialog()
         Catch ex As Exception
-            ' The fallback receives the exception thrown while showing the dialog, not the
-            ' original one.
-            ShowFatalError(ex)
+            ' The fallback shows the original exception, not the one thrown by the dialog.
+            ShowFatalError(CType(args.ExceptionObject, Exception))
         End Try
     End Sub
 
@@ -78,7 +77,7 @@ Public Class ErrorReporter
             Dim bugReportDialog As New ReportDialog(Me, UpdateStrings.ErrorBoxUnexpectedError(), p, args.Exception, True)
             bugReportDialog.ShowDialog()
         Catch ex As Exception
-            ShowFatalError(ex)
+            ShowFatalError(args.Exception)
         End Try
     End Sub
 

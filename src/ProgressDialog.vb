@@ -18,15 +18,17 @@ Public Class ProgressDialog
     End Sub
 
     Public Shared Sub ShowProgress(Text As String, Progress As AsyncOperationBase, Owner As IWin32Window)
-        Dim pb As New ProgressDialog(Text, Progress)
-        ' The reporter starts only once the form is shown, after its controls exist.
-        AddHandler pb.Shown, AddressOf pb._reporter.Start
-        ' Start before ShowDialog, which blocks until the dialog is hidden.
-        Progress.StartOnCurrentContext()
-        pb.ShowDialog(Owner)
+        Using pb As New ProgressDialog(Text, Progress)
+            ' The reporter starts only once the form is shown, after its controls exist.
+            AddHandler pb.Shown, AddressOf pb._reporter.Start
+            ' Start before ShowDialog, which blocks until the dialog is hidden.
+            Progress.StartOnCurrentContext()
+            pb.ShowDialog(Owner)
+            RemoveHandler Progress.Completed, AddressOf pb.HideDialog
+        End Using
     End Sub
 
-    Public Sub HideDialog()
+    Public Sub HideDialog(sender As BackgroundOperation)
         ' Setting the result closes the modal dialog and enables its owner again; under Mono, Hide
         ' ends the loop but leaves the owner disabled.
         Me.DialogResult = DialogResult.OK

@@ -69,7 +69,7 @@ Public MustInherit Class RegistrySettings
         _pathProductName = "\" + _ProductName
         _UserRegKey = "Software" + _pathProducerRegistry + _pathProductName
         ' The key is created first so that opening it for writing finds it.
-        Registry.CurrentUser.CreateSubKey(_UserRegKey)
+        Registry.CurrentUser.CreateSubKey(_UserRegKey).Close()
         _RegKey = Registry.CurrentUser.OpenSubKey(_UserRegKey, True)
         ' Stays 0 when no token is stored.
         Integer.TryParse(Item("ActiveSettingsInstance"), ActiveSettingsInstance)

@@ -25,9 +25,12 @@ Public Module SecurityProductLister
             Using searcher As New ManagementObjectSearcher( _
                         "\\.\" + Namespace_, _
                         "SELECT * FROM " + Querytype)
-                For Each product As ManagementBaseObject In searcher.[Get]()
-                    list.Add(CStr(product.GetPropertyValue("displayName")))
-                Next
+                Using products = searcher.[Get]()
+                    For Each product As ManagementBaseObject In products
+                        list.Add(CStr(product.GetPropertyValue("displayName")))
+                        product.Dispose()
+                    Next
+                End Using
             End Using
             Return list
         Catch e As Exception

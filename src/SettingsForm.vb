@@ -172,18 +172,6 @@ Partial Public Class SettingsForm
         Bootstrap.Settings.AutomaticMp3Conversion = AutomaticMp3ConversionCheckBox.Checked
         Bootstrap.Settings.NeverAskDownloadLocation = NeverAskDownloadLocationCheckBox.Checked
 
-        ' Change if the current language is different than the one stored.
-        If _PrevLanguageIndex <> LanguagesComboBox.SelectedIndex Then
-            ' Save runs before Process.Start so the new instance starts in the new language. The
-            ' main form closes once this dialog has returned (Mono ignores closing the owner of an
-            ' open modal dialog), so the download manager and log settings below are still saved.
-            Bootstrap.Settings.Language = LanguageCodes(LanguagesComboBox.SelectedIndex)
-            Bootstrap.Settings.SaveSettings(True)
-            Process.Start(Application.ExecutablePath)
-
-            My.Application.MainForm.BeginInvoke(New MethodInvoker(AddressOf My.Application.MainForm.Close))
-        End If
-
         ' Index 0 is always the "none" entry, which is stored as Nothing.
         If DownloadManagerComboBox.SelectedIndex = 0 Then
             Bootstrap.Settings.DownloadManager = Nothing
@@ -204,6 +192,18 @@ Partial Public Class SettingsForm
         End If
 
         Bootstrap.Settings.SaveSettings(True)
+
+        ' Change if the current language is different than the one stored.
+        If _PrevLanguageIndex <> LanguagesComboBox.SelectedIndex Then
+            ' Save runs before Process.Start, after every other setting above, so the new instance
+            ' starts in the new language with all of them. The main form closes once this dialog
+            ' has returned (Mono ignores closing the owner of an open modal dialog).
+            Bootstrap.Settings.Language = LanguageCodes(LanguagesComboBox.SelectedIndex)
+            Bootstrap.Settings.SaveSettings(True)
+            Process.Start(Application.ExecutablePath)
+
+            My.Application.MainForm.BeginInvoke(New MethodInvoker(AddressOf My.Application.MainForm.Close))
+        End If
 
         Me.Close()
     End Sub
@@ -301,15 +301,16 @@ Partial Public Class SettingsForm
         ' when the dialog is cancelled.
         Bootstrap.Settings.EnsureDownloadsFolder()
 
-        Dim browser As FolderBrowserDialog = New FolderBrowserDialog()
-        browser.Description = StringResources.SettingsBrowseDownloadFolderPrompt
-        browser.SelectedPath = Bootstrap.Settings.DownloadsFolder
-        browser.ShowNewFolderButton = True
+        Using browser As FolderBrowserDialog = New FolderBrowserDialog()
+            browser.Description = StringResources.SettingsBrowseDownloadFolderPrompt
+            browser.SelectedPath = Bootstrap.Settings.DownloadsFolder
+            browser.ShowNewFolderButton = True
 
-        If (browser.ShowDialog(Me) = Windows.Forms.DialogResult.OK) Then
-            Bootstrap.Settings.DownloadsFolder = browser.SelectedPath
-            Bootstrap.Settings.EnsureDownloadsFolder()
-        End If
+            If (browser.ShowDialog(Me) = Windows.Forms.DialogResult.OK) Then
+                Bootstrap.Settings.DownloadsFolder = browser.SelectedPath
+                Bootstrap.Settings.EnsureDownloadsFolder()
+            End If
+        End Using
 
         Me.AutoDownloadPathLabel.Text = Bootstrap.Settings.DownloadsFolder
     End Sub
@@ -337,6 +338,7 @@ Partial Public Class SettingsForm
 
         For Each dm As DownloadItem In DownloadItem.GetDownloadManagers()
             If (dm.Exists = False) Then
+                dm.Dispose()
                 Continue For
             End If
 

@@ -188,7 +188,7 @@ Public Class StreamCache
                 IsCompleted = True
                 InvokeClients()
             Catch ex As Exception
-                If BytesInCache > 100000 AndAlso retryCount <= 2 AndAlso goAhead AndAlso bytesThisTime > 50000 Then
+                If BytesInCache > 100000 AndAlso retryCount <= 2 AndAlso goAhead AndAlso bytesThisTime > 50000 AndAlso Not Me.isDisposed Then
                     retryCount += 1
                     If resp IsNot Nothing Then resp.Close()
                     Threading.Thread.Sleep(20000)
@@ -202,6 +202,7 @@ Public Class StreamCache
                     If httpResponse IsNot Nothing Then
                         StatusCode = httpResponse.StatusCode
                         StatusDescription = httpResponse.StatusDescription
+                        httpResponse.Close()
                     End If
                 End If
 

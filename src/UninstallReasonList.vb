@@ -7,11 +7,13 @@ Public Class UninstallReasonList
     Public Sub Populate()
         Try
             Dim generator = New Random()
+            ' Each reason draws one random key, so the comparison stays consistent while sorting.
+            Dim keys = Me.ToDictionary(Function(reason) reason, Function(reason) generator.Next())
             Sort(Function(x As UninstallReason, y As UninstallReason)
                      If x Is y Then
                          Return 0
                      End If
-                     Return generator.Next(0, 2) * 2 - 1
+                     Return keys(x).CompareTo(keys(y))
                  End Function)
         Catch ex As Exception
         End Try

@@ -97,16 +97,17 @@ Public Class UpdateChecker
         End If
 
         _currentlySaying = True
-        Dim dialog = New UpdateDialog(_app.ApplicationName, response.GetValue("UpdateShortText"), response.GetValue("UpdateLongText"), Not (String.IsNullOrEmpty(response.GetValue("UpdateUrl"))))
-        If (dialog.ShowDialog() = DialogResult.OK) Then
-            Dim op = New ProgressOperation(Sub(progress As ProgressOperation) UpdateApplicationWorker(progress, response))
-            ProgressDialog.ShowProgress(UpdateStrings.UpdateDownloadingWindowTitle, op, dialog)
-            If (op.HasError()) Then
-                _app.AnonymousReportingManager.ReportError(UpdateStrings.UpdateDownloadError, op.GetError(), Nothing)
+        Using dialog = New UpdateDialog(_app.ApplicationName, response.GetValue("UpdateShortText"), response.GetValue("UpdateLongText"), Not (String.IsNullOrEmpty(response.GetValue("UpdateUrl"))))
+            If (dialog.ShowDialog() = DialogResult.OK) Then
+                Dim op = New ProgressOperation(Sub(progress As ProgressOperation) UpdateApplicationWorker(progress, response))
+                ProgressDialog.ShowProgress(UpdateStrings.UpdateDownloadingWindowTitle, op, dialog)
+                If (op.HasError()) Then
+                    _app.AnonymousReportingManager.ReportError(UpdateStrings.UpdateDownloadError, op.GetError(), Nothing)
+                End If
+            Else
+                CloseUpdateWindow()
             End If
-        Else
-            CloseUpdateWindow()
-        End If
+        End Using
         _currentlySaying = False
     End Sub
 
