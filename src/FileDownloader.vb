@@ -134,9 +134,8 @@ Public Class FileDownloader
                 request.Timeout = 23000
                 request.ReadWriteTimeout = 63000
                 If totalRead <> 0 Then
-                    ' CInt limits resume offsets to the Integer range; larger offsets throw
-                    ' OverflowException.
-                    request.AddRange(CInt(totalRead))
+                    ' The offset stays a Long, so a download past 2 GB resumes too.
+                    request.AddRange(totalRead)
                 End If
                 response = CType(request.GetResponse(), HttpWebResponse)
                 Dim bytesFromCache As String = response.Headers("X-Bytes-From-Cache")
@@ -176,7 +175,7 @@ Public Class FileDownloader
                         canRetry = False
                         Throw New WebException("Download can't be resumed: the server does not support Content-Range")
                     End If
-                    Dim rangeStart As Integer = Integer.Parse(MatchFirstGroup(contentRange, "(?:bytes\s*)?(\d+)"))
+                    Dim rangeStart As Long = Long.Parse(MatchFirstGroup(contentRange, "(?:bytes\s*)?(\d+)"))
                     If rangeStart <> totalRead Then
                         canRetry = False
                         Throw New WebException("Download can't be resumed: bad range returned")
