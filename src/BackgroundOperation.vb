@@ -57,7 +57,7 @@ Public MustInherit Class BackgroundOperation
         _context = context
         _useContext = True
         _worker = AddressOf Execute
-        Dim asyncResult As IAsyncResult = _worker.BeginInvoke(AddressOf OnWorkerFinished, Nothing)
+        _worker.BeginInvoke(AddressOf OnWorkerFinished, Nothing)
     End Sub
 
     Private Sub OnWorkerFinished(asyncResult As IAsyncResult)

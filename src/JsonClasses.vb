@@ -84,8 +84,8 @@ Public Class GroovesharkCountry
     ''' InvalidCastException, and any parts after the sixth are ignored.
     ''' </summary>
     Public Shared Function Ex_Deserialize(country As String) As GroovesharkCountry
-        Dim q = country.Split("-"c)
-        Return New GroovesharkCountry(CLng(q(0)), CLng(q(1)), CLng(q(2)), CLng(q(3)), CLng(q(4)), CLng(q(5)))
+        Dim parts = country.Split("-"c)
+        Return New GroovesharkCountry(CLng(parts(0)), CLng(parts(1)), CLng(parts(2)), CLng(parts(3)), CLng(parts(4)), CLng(parts(5)))
     End Function
 
     ''' <summary>
@@ -94,8 +94,7 @@ Public Class GroovesharkCountry
     ''' non-negative values.
     ''' </summary>
     Public Function Ex_Serialize() As String
-        Dim q = "-"
-        Return String.Join(q, New String() {CStr(CountryCode3), CStr(CountryCode2), CStr(CountryId), CStr(CountryCode1), CStr(CountryCode4), CStr(IpRestriction)})
+        Return String.Join("-", New String() {CStr(CountryCode3), CStr(CountryCode2), CStr(CountryId), CStr(CountryCode1), CStr(CountryCode4), CStr(IpRestriction)})
     End Function
 End Class
 

@@ -17,14 +17,14 @@ Public Class ProtocolResponse
 
             ' An empty entry (a zero byte where a key would start) ends the list.
             If output(i) = &H0 Then Exit Do
-            Dim index3 As Integer = Array.IndexOf(Of Byte)(output, &H0, i)
-            If index3 = -1 Then Throw New Exception("Terminator not found")
-            Dim index2 As Integer = Array.IndexOf(Of Byte)(output, &H3D, i)
-            Dim newKey As String = Encoding.ASCII.GetString(output, i, index2 - i)
-            Dim newValue As String = Encoding.ASCII.GetString(output, index2 + 1, index3 - index2 - 1)
+            Dim terminatorIndex As Integer = Array.IndexOf(Of Byte)(output, &H0, i)
+            If terminatorIndex = -1 Then Throw New Exception("Terminator not found")
+            Dim equalsIndex As Integer = Array.IndexOf(Of Byte)(output, &H3D, i)
+            Dim newKey As String = Encoding.ASCII.GetString(output, i, equalsIndex - i)
+            Dim newValue As String = Encoding.ASCII.GetString(output, equalsIndex + 1, terminatorIndex - equalsIndex - 1)
             ' A repeated key throws here, so a reply must not list the same key twice.
             values.Add(newKey, newValue)
-            i = index3 + 1
+            i = terminatorIndex + 1
         Loop
 
         ' A reply counts as parsed only when Successful is exactly "1". If the key is absent, the
