@@ -1,7 +1,7 @@
 Public Class GroovesharkSearchTrack
 	Inherits UrlSource
 	
-	Friend __AccurateResult As SearchArtist.SearchArtistResult
+	Friend SongResult As SearchArtist.SearchArtistResult
 	
 	Public Overrides ReadOnly Property SupportsDownload() As Boolean
 		Get
@@ -9,15 +9,15 @@ Public Class GroovesharkSearchTrack
 		End Get
 	End Property
 	
-	Public Sub New(ByVal _Result As SearchArtist.SearchArtistResult)
-		MyBase.New(StreamingProxy.BuildProxyUrl(String.Format("{0} - {1}", _Result.ArtistName, _Result.SongName), "?type=grooveshark&songId=" + _Result.SongID.ToString + "&artistId=" + _Result.ArtistID.ToString + "&" + TinySongSearch._client.Ex_SerializeParameters()))
+	Public Sub New(ByVal result As SearchArtist.SearchArtistResult)
+		MyBase.New(StreamingProxy.BuildProxyUrl(String.Format("{0} - {1}", result.ArtistName, result.SongName), "?type=grooveshark&songId=" + result.SongID.ToString + "&artistId=" + result.ArtistID.ToString + "&" + TinySongSearch._client.Ex_SerializeParameters()))
 		
-		Me.__AccurateResult = _Result
-		Me.Album = Me.__AccurateResult.AlbumName
-		Me.Artist = Me.__AccurateResult.ArtistName
-		Me.Song = Me.__AccurateResult.SongName
+		Me.SongResult = result
+		Me.Album = Me.SongResult.AlbumName
+		Me.Artist = Me.SongResult.ArtistName
+		Me.Song = Me.SongResult.SongName
 		
 		Me.Host = "tinysong.com"
-		Me.Duration = New TimeSpan(0, 0, Me.__AccurateResult.EstimateDuration)
+		Me.Duration = New TimeSpan(0, 0, Me.SongResult.EstimateDuration)
 	End Sub
 End Class

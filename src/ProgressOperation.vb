@@ -18,9 +18,9 @@ Public Class ProgressOperation
     Private _enabled As Boolean = True
     Public Event EnabledChanged As EnabledChangedHandler
 
-    Public Sub New(configure As Action(Of ProgressOperation))
+    Public Sub New(work As Action(Of ProgressOperation))
         Me.New()
-        DoWorkAction = Sub() RunConfigure(configure)
+        DoWorkAction = Sub() RunWork(work)
     End Sub
 
     Protected Sub New()
@@ -29,8 +29,8 @@ Public Class ProgressOperation
         AddHandler Changed, AddressOf RaiseChangedEvent
     End Sub
 
-    Private Sub RunConfigure(configure As Action(Of ProgressOperation))
-        configure(Me)
+    Private Sub RunWork(work As Action(Of ProgressOperation))
+        work(Me)
     End Sub
 
     ''' <summary>
@@ -52,7 +52,7 @@ Public Class ProgressOperation
     ''' <summary>
     ''' Created lazily and reused for the life of this instance.
     ''' </summary>
-    Public Function GetCache() As ProgressReporter
+    Public Function GetReporter() As ProgressReporter
         If _reporter Is Nothing Then
             _reporter = New ProgressReporter(Me)
         End If

@@ -237,7 +237,7 @@ Public MustInherit Class SearchResult
         If (TypeOf SearchEngine Is TinySongSearch) Then
             ' A TinySong result must be a GroovesharkSearchTrack or this cast throws. The term is
             ' score / 1500 - 10, so a score of 15000 nets 0.
-            Dim score = DirectCast(Me, GroovesharkSearchTrack).__AccurateResult.Score
+            Dim score = DirectCast(Me, GroovesharkSearchTrack).SongResult.Score
             Relevance += score * 0.0006666666666666666 - 10
         End If
     End Sub
