@@ -643,7 +643,7 @@ Public Class AutoDownloadForm
     End Sub
 
     Private Sub PlayButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles PlayButton.Click
-        Me.displayedDownload.OpenLocation(Me)
+        Me.displayedDownload.Play(Me)
         ' After playing, the dialog may close itself, unless a download is still active.
         Me.StartCloseTimer()
     End Sub
@@ -759,7 +759,7 @@ Public Class AutoDownloadForm
 
     Private Sub CurrentDownload_Completed()
         Me.UpdateFileInfo()
-        If Me.currentDownloadInfo IsNot Nothing AndAlso Me.currentDownloadInfo.IsValidMp3() Then
+        If Me.currentDownloadInfo IsNot Nothing AndAlso Me.currentDownloadInfo.IsLowBitrate() Then
             Me.CancelCurrentDownload()
             Me.DownloadNextBestResult()
         End If

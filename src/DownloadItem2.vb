@@ -48,7 +48,7 @@ Public Class DownloadItem2
         End Get
     End Property
 
-    Public Function IsValidMp3() As Boolean
+    Public Function IsLowBitrate() As Boolean
         If mp3Data Is Nothing OrElse mp3Data.Bitrate >= 95 Then Return False
         Return True
     End Function
@@ -255,7 +255,7 @@ Public Class DownloadItem2
         End Get
     End Property
 
-    Public Sub OpenLocation(ByVal owner As System.Windows.Forms.IWin32Window)
+    Public Sub Play(ByVal owner As System.Windows.Forms.IWin32Window)
         If Status = DownloadStatus.Ready Then
             ShellLauncher.OpenWithMediaPlayer(ActualPath)
         Else
