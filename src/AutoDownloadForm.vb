@@ -4,11 +4,11 @@ Public Class AutoDownloadForm
 
     Private mainTaskbar As ShellTaskbar
     ' words of every name that was tried so far
-    Private ignoreWords As New List(Of String)()
+    Private seenWords As New List(Of String)()
     ' words the user asked to leave out
     Private excludedWords As New List(Of String)()
     Private searchText As String
-    Private filteredKeywords() As String
+    Private searchWords() As String
     Private fileSearch As SearchSession
     Private searchResults As New List(Of UrlSource)()
     Private triedUrls As New List(Of String)()
@@ -159,7 +159,7 @@ Public Class AutoDownloadForm
     Private Sub StartSearch()
         Me.ProgressBar.Visible = True
         ' These words are never offered for removal.
-        Me.filteredKeywords = TextTokenizer.SplitWords(Me.searchText)
+        Me.searchWords = TextTokenizer.SplitWords(Me.searchText)
 
         Me.InputPanel.Visible = False
         Me.StatusLabel.Visible = True
@@ -311,13 +311,13 @@ Public Class AutoDownloadForm
         filter._stopWords = New String() {"mp3", "download", "the", "of"}
         Dim words() As String = TextTokenizer.SplitWords(Me.currentDownloadInfo.Name)
         ' A word is offered for removal only if it already appeared in an earlier tried name,
-        ' because ignoreWords is extended after this filter runs, so keep the AddRange below the
+        ' because seenWords is extended after this filter runs, so keep the AddRange below the
         ' ToList. Example: search "song", first name gives {song, live}, nothing offered; second
         ' name gives {song, live, remix}, only "live" is offered, since "song" is in the search
         ' and "remix" has not been seen before.
         Dim newWords As List(Of String) = words.Where(New Func(Of String, Boolean)(AddressOf filter.IsUsableWord)).Distinct().ToList()
 
-        Me.ignoreWords.AddRange(words)
+        Me.seenWords.AddRange(words)
         If newWords.Count > 0 Then
             ' The controls are copied to a list first because removing them while enumerating the
             ' collection would fail. The label stays; all older links go.
@@ -367,13 +367,13 @@ Public Class AutoDownloadForm
         End If
     End Sub
 
-    Private Sub UpdateProgress(ByVal rawPercentDone As Single)
+    Private Sub UpdateProgress(ByVal progress As Single)
         If Not Me.HasActiveDownload Then Return
         ' Expects a fraction from 0 to 1, because ProgressBar.Value throws outside its range.
         ' Example: 0.5 with Maximum 100 gives 50, and the taskbar gets 128 of 256.
-        Me.ProgressBar.Value = CInt(rawPercentDone * Me.ProgressBar.Maximum)
+        Me.ProgressBar.Value = CInt(progress * Me.ProgressBar.Maximum)
         If Me.mainTaskbar IsNot Nothing Then
-            Me.mainTaskbar.SetProgressValue(CInt(rawPercentDone * 256.0F), 256, Me.Handle)
+            Me.mainTaskbar.SetProgressValue(CInt(progress * 256.0F), 256, Me.Handle)
         Else
             Me.UpdateTitle()
         End If
@@ -791,7 +791,7 @@ Public Class AutoDownloadForm
             ' Rejects words of one character, words not seen in an earlier tried name, words of
             ' the search text, words starting with a digit and stop words. _owner and _stopWords
             ' must be set before this is called.
-            If word.Length <= 1 OrElse Not Me._owner.ignoreWords.Contains(word) OrElse Me._owner.filteredKeywords.Contains(word) OrElse Char.IsDigit(word(0)) OrElse Me._stopWords.Contains(word) Then
+            If word.Length <= 1 OrElse Not Me._owner.seenWords.Contains(word) OrElse Me._owner.searchWords.Contains(word) OrElse Char.IsDigit(word(0)) OrElse Me._stopWords.Contains(word) Then
                 Return False
             End If
             Return True
