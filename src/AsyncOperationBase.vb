@@ -64,8 +64,6 @@ Public Interface IResultBox(Of T)
     Function GetResult() As T
 End Interface
 
-Public Delegate Sub ActionInvoker()
-
 ''' <summary>
 ''' Shows an operation's progress on the controls it is given: a button cancels it, a progress bar
 ''' follows it (a marquee while its progress is not enabled), a form's title shows its text.

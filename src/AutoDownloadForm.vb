@@ -557,14 +557,13 @@ Public Class AutoDownloadForm
         If Me.fileSearch IsNot Nothing Then
 
             ' Stop searching
-            DirectCast(Me.fileSearch, AsyncOperationBase).Cancel()
+            Me.fileSearch.Cancel()
 
             ' Finish runs from several paths, including FormClosing after Close, so stats are
             ' logged once per form. A form that never searched logs nothing.
             If Me.statsLogged Then Return
             Me.statsLogged = True
-            Dim s As String = "AutoDload"
-            Bootstrap.LogStat(s, Me.searchText, String.Join("|;|", Me.currentDownloads.Select(Function(download As DownloadItem2) download.SerializedInfo).ToArray()), String.Join(";", Me.excludedWords.ToArray()), Bootstrap.Settings.AlwaysUseStreamingProxy)
+            Bootstrap.LogStat("AutoDload", Me.searchText, String.Join("|;|", Me.currentDownloads.Select(Function(download As DownloadItem2) download.SerializedInfo).ToArray()), String.Join(";", Me.excludedWords.ToArray()), Bootstrap.Settings.AlwaysUseStreamingProxy)
         End If
     End Sub
 
@@ -814,8 +813,7 @@ Public Class AutoDownloadForm
 
             <DebuggerStepThrough()>
             Public Sub OnClick(ByVal sender As Object, ByVal e As EventArgs)
-                Dim action As New ActionInvoker(AddressOf Me.Dismiss)
-                action.Invoke()
+                Me.Dismiss()
             End Sub
 
             Public Sub Dismiss()
