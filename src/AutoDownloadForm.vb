@@ -12,11 +12,11 @@ Public Class AutoDownloadForm
     Private fileSearch As SearchSession
     Private searchResults As New List(Of UrlSource)()
     Private triedUrls As New List(Of String)()
-    Private currentDownloads As New List(Of DownloadItem2)()
+    Private currentDownloads As New List(Of AutoDownloadItem)()
     Private searchExhausted As Boolean = False
     Private waitingForResults As Boolean = True
-    Private currentDownloadInfo As DownloadItem2
-    Private displayedDownload As DownloadItem2
+    Private currentDownloadInfo As AutoDownloadItem
+    Private displayedDownload As AutoDownloadItem
     Private closeTimer As Timer
     Private closeCountdown As Integer
     Private mainForm As HistoryForm
@@ -81,7 +81,7 @@ Public Class AutoDownloadForm
                 Me.Text = "100% " & Me.originalTitle
                 Return
             End If
-            Dim download As DownloadItem2 = Me.currentDownloadInfo
+            Dim download As AutoDownloadItem = Me.currentDownloadInfo
             If download IsNot Nothing Then
                 Dim operation As FileDownloader = download.DownloadOperation
                 If operation IsNot Nothing AndAlso operation.GetEnabled() Then
@@ -292,7 +292,7 @@ Public Class AutoDownloadForm
         ' again, even if this download fails.
         Me.triedUrls.Add(source.RawUrl)
 
-        Me.currentDownloadInfo = New DownloadItem2(source, Me.triedUrls)
+        Me.currentDownloadInfo = New AutoDownloadItem(source, Me.triedUrls)
         Me.currentDownloads.Add(Me.currentDownloadInfo)
         AddHandler Me.currentDownloadInfo.Completed, AddressOf Me.CurrentDownload_Completed
         AddHandler Me.currentDownloadInfo.Started, AddressOf Me.CurrentDownload_Started
@@ -362,7 +362,7 @@ Public Class AutoDownloadForm
             Return
         End If
 
-        If Me.displayedDownload.Status = DownloadItem2.DownloadStatus.Downloading Then
+        If Me.displayedDownload.Status = AutoDownloadItem.DownloadStatus.Downloading Then
             Me.TransferRateEdit.Text = ByteSize.Format(CLng(rawTransferRate), "0", ByteSize.Unit.Auto) & " / sec"
         End If
     End Sub
@@ -473,9 +473,9 @@ Public Class AutoDownloadForm
         Me.SizeEdit.ForeColor = Color.Black
         ' Requires displayedDownload to be set, which happens with the first StartDownload.
         Me.PlayButton.Enabled = Not Me.displayedDownload.Deleted
-        Me.RemoveButton.Enabled = (Me.displayedDownload.Status = DownloadItem2.DownloadStatus.Ready)
+        Me.RemoveButton.Enabled = (Me.displayedDownload.Status = AutoDownloadItem.DownloadStatus.Ready)
         Me.RemoveButton.Text = If(Me.displayedDownload.Deleted, StringResources.AutoDownloadRestore, StringResources.AutoDownloadDelete)
-        If Me.displayedDownload.Status = DownloadItem2.DownloadStatus.Downloading Then
+        If Me.displayedDownload.Status = AutoDownloadItem.DownloadStatus.Downloading Then
             Me.UpdateTransferRate(Me.displayedDownload.DownloadOperation.GetSpeed())
         End If
 
@@ -486,7 +486,7 @@ Public Class AutoDownloadForm
         Me.FileInfoGroup.Text = Me.displayedDownload.Name
         Me.FileInfoGroup.Text = Me.displayedDownload.Name
         Dim thisInfo As Mp3Info
-        Dim isDownloading As Boolean = Me.displayedDownload.Status = DownloadItem2.DownloadStatus.Downloading
+        Dim isDownloading As Boolean = Me.displayedDownload.Status = AutoDownloadItem.DownloadStatus.Downloading
         Me.TransferRateEdit.Visible = isDownloading
         Me.SpeedLabel.Visible = isDownloading
 
@@ -563,7 +563,7 @@ Public Class AutoDownloadForm
             ' logged once per form. A form that never searched logs nothing.
             If Me.statsLogged Then Return
             Me.statsLogged = True
-            Bootstrap.LogStat("AutoDload", Me.searchText, String.Join("|;|", Me.currentDownloads.Select(Function(download As DownloadItem2) download.SerializedInfo).ToArray()), String.Join(";", Me.excludedWords.ToArray()), Bootstrap.Settings.AlwaysUseStreamingProxy)
+            Bootstrap.LogStat("AutoDload", Me.searchText, String.Join("|;|", Me.currentDownloads.Select(Function(download As AutoDownloadItem) download.SerializedInfo).ToArray()), String.Join(";", Me.excludedWords.ToArray()), Bootstrap.Settings.AlwaysUseStreamingProxy)
         End If
     End Sub
 
@@ -606,7 +606,7 @@ Public Class AutoDownloadForm
 
     Private Sub RemoveButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RemoveButton.Click
         Me.StopCloseTimer()
-        Dim downl As DownloadItem2 = Me.displayedDownload
+        Dim downl As AutoDownloadItem = Me.displayedDownload
         Try
             If downl.Deleted Then
                 downl.Deleted = False
@@ -625,9 +625,9 @@ Public Class AutoDownloadForm
         If Me.DownloadList.Items.Count = 0 Then Return
         If Me.DownloadList.SelectedItems.Count <> 1 Then
             ' the last item if none is selected
-            Me.displayedDownload = CType(Me.DownloadList.Items(Me.DownloadList.Items.Count - 1).Tag, DownloadItem2)
+            Me.displayedDownload = CType(Me.DownloadList.Items(Me.DownloadList.Items.Count - 1).Tag, AutoDownloadItem)
         Else
-            Me.displayedDownload = CType(Me.DownloadList.SelectedItems(0).Tag, DownloadItem2)
+            Me.displayedDownload = CType(Me.DownloadList.SelectedItems(0).Tag, AutoDownloadItem)
         End If
 
         Me.UpdateFileInfo()
@@ -664,7 +664,7 @@ Public Class AutoDownloadForm
         Me.Finish()
         ' Files marked deleted are removed only here, so Restore works until the form closes. A
         ' failed delete is ignored so closing is not blocked.
-        For Each dl As DownloadItem2 In Me.currentDownloads
+        For Each dl As AutoDownloadItem In Me.currentDownloads
             If dl.Deleted Then
                 Try
                     File.Delete(dl.ActualPath)
@@ -690,7 +690,7 @@ Public Class AutoDownloadForm
     Private Sub OpenFolderLink_LinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs) Handles OpenFolderLink.LinkClicked
         ' A file is selected only when it is finished and not marked deleted; otherwise the
         ' configured location is opened instead.
-        If Me.displayedDownload.Status = DownloadItem2.DownloadStatus.Ready AndAlso Not Me.displayedDownload.Deleted Then
+        If Me.displayedDownload.Status = AutoDownloadItem.DownloadStatus.Ready AndAlso Not Me.displayedDownload.Deleted Then
             ShellLauncher.SelectFileInExplorer(Me.displayedDownload.ActualPath)
         Else
             ShellLauncher.StartProcess(Bootstrap.Settings.DownloadsFolder)

@@ -47,16 +47,16 @@ Public Class ProgramTests
     Public Sub AutomaticDownloadSavesTheSongInTheDownloadsFolderAndReadsItsHeader()
         Dim song = FirstResult(GetType(DilanDauSearch), "shakira whenever wherever")
         Threading.SynchronizationContext.SetSynchronizationContext(New Threading.SynchronizationContext())
-        Dim item As New DownloadItem2(song, New List(Of String))
+        Dim item As New AutoDownloadItem(song, New List(Of String))
         Dim completed As New Threading.ManualResetEvent(False)
         AddHandler item.Completed, Sub() completed.Set()
         item.Start()
         Assert.True(completed.WaitOne(60000))
         Dim deadline = Now.AddSeconds(60)
-        Do While item.Status <> DownloadItem2.DownloadStatus.Ready AndAlso Now < deadline
+        Do While item.Status <> AutoDownloadItem.DownloadStatus.Ready AndAlso Now < deadline
             Threading.Thread.Sleep(100)
         Loop
-        Assert.Equal(DownloadItem2.DownloadStatus.Ready, item.Status)
+        Assert.Equal(AutoDownloadItem.DownloadStatus.Ready, item.Status)
         Assert.Equal(192, item.Mp3Info.Bitrate)
         Assert.Equal(196, item.Mp3Info.Duration, 1)
         Assert.Equal(Path.GetFullPath(Bootstrap.Settings.DownloadsFolder), Path.GetDirectoryName(item.ActualPath))
@@ -82,7 +82,7 @@ Public Class ProgramTests
             Dim fields = shown().Split("|"c)
             Assert.Equal({StringResources.DownloadFinished, "Stromae - Alors on danse", "128 kbps", "00:03:26"}, fields.Take(4))
             Assert.NotEmpty(fields(4))
-            Dim download = DirectCast(form.Invoke(Function() form.DownloadList.Items(0).Tag), DownloadItem2)
+            Dim download = DirectCast(form.Invoke(Function() form.DownloadList.Items(0).Tag), AutoDownloadItem)
             Assert.True(File.Exists(download.ActualPath))
         Finally
             form.Invoke(Sub() form.Close())

@@ -2,7 +2,7 @@
 ''' One MP3 download shown as a list row: resolve the address, download to a temporary file, read
 ''' the MP3 header from the first bytes, then move the file into place.
 ''' </summary>
-Public Class DownloadItem2
+Public Class AutoDownloadItem
 
     Private filePath As String
     Public ReadOnly Property ActualPath() As String
