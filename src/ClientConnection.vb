@@ -12,9 +12,9 @@ Public Class ClientConnection
     Private ReadOnly _changed As New Threading.AutoResetEvent(False)
     Public ReadOnly Stream As IO.Stream
     ''' <summary>True once the response headers are sent.</summary>
-    Public IsConnectionBuffered As Boolean
+    Public HeadersSent As Boolean
     ''' <summary>How many of the cache's bytes the client was sent.</summary>
-    Public BytesInClientCache As Integer
+    Public BytesSent As Integer
 
     Public Sub New(cache As StreamCache, client As TcpClient)
         _cache = cache
@@ -27,7 +27,7 @@ Public Class ClientConnection
         _changed.Set()
     End Sub
 
-    Public Sub EnterLoopAndDo()
+    Public Sub ServeUntilComplete()
         Do Until _cache.ServeClient(Me)
             _changed.WaitOne()
         Loop

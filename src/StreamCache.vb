@@ -70,19 +70,18 @@ Public Class StreamCache
     End Function
 
     Private Shared Function GetGenericRequest(ByVal parameters As Dictionary(Of String, String)) As HttpWebRequest
-        Dim req = Http.CreateRequest(parameters("url"), False)
-        Return req
+        Return Http.CreateRequest(parameters("url"), False)
     End Function
 
     Public Sub New(ByVal url As String)
         Me.SourceUrl = url
         clients = New List(Of ClientConnection)
-        clients_ = New Object
+        clientsLock = New Object
         Threading.ThreadPool.QueueUserWorkItem(AddressOf StartDownload)
     End Sub
 
     Private Sub InvokeClients()
-        SyncLock clients_
+        SyncLock clientsLock
             For Each i In clients
                 i.Invoke()
             Next
@@ -90,16 +89,16 @@ Public Class StreamCache
     End Sub
 
 
-    Private clients_ As Object
+    Private clientsLock As Object
     Private Sub StartDownload(ByVal x As Object)
         Dim resp As HttpWebResponse = Nothing
         Dim req As HttpWebRequest = Nothing
         Dim retryCount As Integer
-        Dim goAhead As Boolean = True
+        Dim canRetry As Boolean = True
         Dim bytesThisTime As Integer
-        Dim maxCacheLen As Integer = 1024 * 1024 * 7
-        Dim maxCacheLenInclusive As Integer = maxCacheLen * 32
-        DownloadedBuffer = New Byte(maxCacheLen) {}
+        Dim initialCacheLength As Integer = 1024 * 1024 * 7
+        Dim maxCacheLenInclusive As Integer = initialCacheLength * 32
+        DownloadedBuffer = New Byte(initialCacheLength) {}
         BytesInCache = 0
         StartDate = Date.UtcNow
 
@@ -107,13 +106,13 @@ Public Class StreamCache
         Do
 
             Try
-                Dim ob = GetWebResponseOrGrooveshark(Me.SourceUrl)
-                If TypeOf ob Is HttpWebRequest Then
-                    req = CType(ob, HttpWebRequest)
+                Dim requestOrResponse = GetWebResponseOrGrooveshark(Me.SourceUrl)
+                If TypeOf requestOrResponse Is HttpWebRequest Then
+                    req = CType(requestOrResponse, HttpWebRequest)
                     If BytesInCache <> 0 Then req.AddRange(BytesInCache)
                     resp = CType(req.GetResponse(), HttpWebResponse)
                 Else
-                    resp = CType(ob, HttpWebResponse)
+                    resp = CType(requestOrResponse, HttpWebResponse)
 
 
                 End If
@@ -121,11 +120,11 @@ Public Class StreamCache
                 If retryCount = 0 Then
                     Dim len = resp.ContentLength
                     If len <> -1 AndAlso len < 100000 Then
-                        goAhead = False
-                        Throw New WebException(StreamingProxy.SessionToken)
+                        canRetry = False
+                        Throw New WebException(StreamingProxy.UnexpectedSizeMessage)
                     End If
                     If len > maxCacheLenInclusive Then
-                        goAhead = False
+                        canRetry = False
                         Throw New Exception("File is too large")
                     End If
                     TotalLength = CInt(len)
@@ -140,7 +139,7 @@ Public Class StreamCache
                 If retryCount > 0 Then
                     Dim cr = resp.Headers(HttpResponseHeader.ContentRange)
                     If cr Is Nothing Then
-                        goAhead = False
+                        canRetry = False
                         Throw New WebException("Download can't be resumed: the server does not support Content-Range")
                     Else
                         Dim actualPosition = Integer.Parse(Bootstrap.MatchGroupOrThrow(cr, "(?:bytes\s*)?(\d+)"))
@@ -157,7 +156,7 @@ Public Class StreamCache
                     If BytesInCache + read > DownloadedBuffer.Length Then
 
                         If DownloadedBuffer.Length >= maxCacheLenInclusive Then
-                            goAhead = False
+                            canRetry = False
                             Throw New Exception("File is too large")
                         End If
 
@@ -177,8 +176,7 @@ Public Class StreamCache
 
                     If Me.isDisposed Then Exit Do
                     InvokeClients()
-                    Dim sleep = clients.Count = 0
-                    If sleep Then
+                    If clients.Count = 0 Then
                         Threading.Thread.Sleep(CInt(read / 25))
                     End If
                 Loop
@@ -188,7 +186,7 @@ Public Class StreamCache
                 IsCompleted = True
                 InvokeClients()
             Catch ex As Exception
-                If BytesInCache > 100000 AndAlso retryCount <= 2 AndAlso goAhead AndAlso bytesThisTime > 50000 AndAlso Not Me.isDisposed Then
+                If BytesInCache > 100000 AndAlso retryCount <= 2 AndAlso canRetry AndAlso bytesThisTime > 50000 AndAlso Not Me.isDisposed Then
                     retryCount += 1
                     If resp IsNot Nothing Then resp.Close()
                     Threading.Thread.Sleep(20000)
@@ -220,18 +218,18 @@ Public Class StreamCache
 
 
     Public Function AddClient(ByVal client As TcpClient) As ClientConnection
-        Dim h As New ClientConnection(Me, client)
-        SyncLock clients_
+        Dim connection As New ClientConnection(Me, client)
+        SyncLock clientsLock
             If disposeTimer IsNot Nothing Then disposeTimer.Change(Threading.Timeout.Infinite, Threading.Timeout.Infinite)
-            clients.Add(h)
+            clients.Add(connection)
 
         End SyncLock
-        Return h
+        Return connection
     End Function
 
     Public Sub RemoveClient(ByVal client As ClientConnection)
         Dim timerInterval = 20000
-        SyncLock clients_
+        SyncLock clientsLock
             clients.Remove(client)
 
 
@@ -254,7 +252,7 @@ Public Class StreamCache
     Public Function ServeClient(ByVal client As ClientConnection) As Boolean
 
 
-        If client.IsConnectionBuffered = False AndAlso IsHeadersValid Then
+        If client.HeadersSent = False AndAlso IsHeadersValid Then
 
             Dim writer = New System.IO.StreamWriter(client.Stream, System.Text.Encoding.ASCII)
             writer.WriteLine("HTTP/1.1 " & CInt(StatusCode).ToString() & " " & StatusDescription)
@@ -272,21 +270,21 @@ Public Class StreamCache
 
             writer.Flush()
 
-            client.IsConnectionBuffered = True
+            client.HeadersSent = True
         End If
 
-        If client.IsConnectionBuffered Then
+        If client.HeadersSent Then
             Dim newBytesInClientCache = BytesInCache
             Dim cache = DownloadedBuffer
 
-            If client.BytesInClientCache < newBytesInClientCache Then
-                Dim bytes = newBytesInClientCache - client.BytesInClientCache
-                client.Stream.Write(cache, client.BytesInClientCache, bytes)
-                client.BytesInClientCache += bytes
+            If client.BytesSent < newBytesInClientCache Then
+                Dim bytes = newBytesInClientCache - client.BytesSent
+                client.Stream.Write(cache, client.BytesSent, bytes)
+                client.BytesSent += bytes
             End If
         End If
 
-        If IsCompleted AndAlso client.BytesInClientCache = BytesInCache Then Return True
+        If IsCompleted AndAlso client.BytesSent = BytesInCache Then Return True
 
         Return False
     End Function

@@ -6,12 +6,12 @@ Public Class StreamingProxy
     Private Shared listener As TcpListener
     Public Shared ReadOnly Port As Integer = 8083
     Private Shared downloadCache As Dictionary(Of String, StreamCache)
-    Private Shared cacheCleanupTimer As System.Timers.Timer
+    Private Shared idleExitTimer As System.Timers.Timer
     Private Shared startStopLock As Object
     Friend Shared ReadOnly ProxyAliveCache As New TimedCache(Of Boolean)(AddressOf IsProxyResponding, 30000)
-    Public Shared SessionToken As String
+    Public Shared UnexpectedSizeMessage As String
 
-    Private Shared Sub CacheCleanupTimerCallback(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
+    Private Shared Sub IdleExitTimerCallback(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
         ' One or more active downloads will prevent the timer from removing themselves from the cache
         ' To solve this issue, when there are no more active connections to the cache, the app is just closed
         Environment.Exit(0)
@@ -21,7 +21,7 @@ Public Class StreamingProxy
         Return fileUrl.StartsWith("http://127.0.0.1")
     End Function
 
-    Public Shared Function ResolveStreamUrl(ByVal referrer As String, ByVal fileUrl As String) As String
+    Public Shared Function ResolveStreamUrl(ByVal title As String, ByVal fileUrl As String) As String
         If IsLocalRequest(fileUrl) Then
 
             Dim type = HtmlSlicer.GetBetween(fileUrl, "type=", "&", True)
@@ -34,7 +34,7 @@ Public Class StreamingProxy
         If Bootstrap.Settings.AlwaysUseStreamingProxy Then
             LaunchProxy()
 
-            Return BuildProxyUrl(referrer, "?type=generic&url=" & Uri.EscapeDataString(fileUrl))
+            Return BuildProxyUrl(title, "?type=generic&url=" & Uri.EscapeDataString(fileUrl))
         Else
             Return fileUrl
         End If
@@ -96,15 +96,14 @@ Public Class StreamingProxy
 
         Try
             downloadCache = New Dictionary(Of String, StreamCache)
-            cacheCleanupTimer = New System.Timers.Timer
+            idleExitTimer = New System.Timers.Timer
             startStopLock = New Object
-            cacheCleanupTimer.Interval = 900000 '15 minuti
-            AddHandler cacheCleanupTimer.Elapsed, AddressOf CacheCleanupTimerCallback
-            cacheCleanupTimer.Start()
+            idleExitTimer.Interval = 900000 '15 minuti
+            AddHandler idleExitTimer.Elapsed, AddressOf IdleExitTimerCallback
+            idleExitTimer.Start()
 
-            Dim listenPort As Integer = Port
-            SessionToken = Messages.GetDownloadUnexpectedSize()
-            listener = New TcpListener(IPAddress.Loopback, listenPort)
+            UnexpectedSizeMessage = Messages.GetDownloadUnexpectedSize()
+            listener = New TcpListener(IPAddress.Loopback, Port)
 
             Try
                 listener.Start()
@@ -138,7 +137,7 @@ Public Class StreamingProxy
 
     Private Shared Sub ConnectionHandler(ByVal objTcpClient As Object)
         SyncLock startStopLock
-            cacheCleanupTimer.Stop()
+            idleExitTimer.Stop()
         End SyncLock
 
         Dim client = CType(objTcpClient, TcpClient)
@@ -165,7 +164,7 @@ Public Class StreamingProxy
                 writer.Close()
                 client.Close()
                 SyncLock startStopLock
-                    If Not downloadCache.Any Then cacheCleanupTimer.Start()
+                    If Not downloadCache.Any Then idleExitTimer.Start()
                 End SyncLock
                 Return
             End If
@@ -180,7 +179,7 @@ Public Class StreamingProxy
             End SyncLock
 
 
-            entry.EnterLoopAndDo()
+            entry.ServeUntilComplete()
             entry.Dispose()
             entry = Nothing
 
@@ -208,7 +207,7 @@ Public Class StreamingProxy
             downloadCache.Remove(entry.SourceUrl)
             entry.Dispose()
 
-            If Not downloadCache.Any Then cacheCleanupTimer.Start()
+            If Not downloadCache.Any Then idleExitTimer.Start()
         End SyncLock
     End Sub
 

@@ -17,7 +17,7 @@ Public Class TimedCache(Of T)
         _value = _getData()
         _lastCached = Environment.TickCount And Integer.MaxValue
     End Sub
-    Private Function ShouldReload() As Boolean
+    Private Function IsFresh() As Boolean
         If _lastCached = 0 Then
             Return False
         End If
@@ -29,7 +29,7 @@ Public Class TimedCache(Of T)
     End Function
 
     Public Function GetValue() As T
-        If Not (ShouldReload()) Then
+        If Not (IsFresh()) Then
             Refresh()
         End If
         Return _value
