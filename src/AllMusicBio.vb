@@ -15,45 +15,45 @@ Public Class LastFmArtistSearch
 
         sourceCode = Http.GetString("http://www.last.fm/search?q=" & Uri.EscapeDataString(artistName) & "&type=artist&setlang=" & proposedLanguage, False, Nothing)
 
-        Dim info As New ArtistSearchFilter
+        Dim filter As New ArtistSearchFilter
         ' Must be set before the query below is turned into a list, because the parse step runs
         ' only then and reads these words.
-        info.ExcludedNames = TextTokenizer.SplitWords(artistName)
+        filter.ExcludedNames = TextTokenizer.SplitWords(artistName)
 
         ' Only the first five list entries are parsed, and the index each gets is its place among
         ' those five, counted before entries without an image are dropped.
         Dim searchingArtists = New HtmlChunker(HtmlSlicer.GetBetween(sourceCode, "<div id=""artistResults""", "</ul>", False), "<li") _
                                .Take(5) _
-                               .Select(AddressOf info.ParseResult) _
+                               .Select(AddressOf filter.ParseResult) _
                                .Where(Function(result) Not result.ImageSource Is Nothing)
 
         Dim results As New List(Of ArtistResult)(searchingArtists)
 
         ' An empty list makes this index throw, so a search with no usable hit ends in an
         ' exception.
-        Dim name As ArtistResult = results(0)
-        Dim nameIndex As Integer = 0
+        Dim best As ArtistResult = results(0)
+        Dim bestIndex As Integer = 0
         For i = 1 To results.Count - 1
             ' Only a strictly lower rank replaces the pick, so ties go to the earlier entry.
-            If Not results(i).Rank < name.Rank Then Continue For
-            name = results(i)
-            nameIndex = i
+            If Not results(i).Rank < best.Rank Then Continue For
+            best = results(i)
+            bestIndex = i
         Next
 
-        Dim allNames As New List(Of String)
+        Dim tags As New List(Of String)
         ' Tags are the usable words of every entry listed before the chosen one; they are empty
         ' when the first entry wins.
-        For i = 0 To nameIndex - 1
-            allNames.AddRange(results(i).FilteredWords)
+        For i = 0 To bestIndex - 1
+            tags.AddRange(results(i).FilteredWords)
         Next
 
-        Dim artistUrl As String = "http://www.last.fm/music/" & name.ArtistPath & "?setlang=" & proposedLanguage
+        Dim artistUrl As String = "http://www.last.fm/music/" & best.ArtistPath & "?setlang=" & proposedLanguage
         sourceCode = Http.GetString(artistUrl, False, Nothing)
 
-        name.Summary = Http.GetStringWithoutEntites(HtmlSlicer.GetBetween(sourceCode, "<div id=""wikiAbstract"">", "<div class=""wikiOptions"">", False)).Trim
-        name.ImageUrl = "http://userserve-ak.last.fm/serve/252/" & name.ImageSource
-        name.Tags = allNames.ToArray
-        name.SimilarArtists = New List(Of String)
+        best.Summary = Http.GetStringWithoutEntites(HtmlSlicer.GetBetween(sourceCode, "<div id=""wikiAbstract"">", "<div class=""wikiOptions"">", False)).Trim
+        best.ImageUrl = "http://userserve-ak.last.fm/serve/252/" & best.ImageSource
+        best.Tags = tags.ToArray
+        best.SimilarArtists = New List(Of String)
 
         Dim similarCount As Integer = 0
         For Each similar In New HtmlChunker(HtmlSlicer.After(sourceCode, "<ul id=""similarArtistsImages""", False).AsString, "class=""overlay""></span></span>", "</a>")
@@ -72,11 +72,11 @@ Public Class LastFmArtistSearch
 
             ' A name dropped here has already used one of the four slots.
             If similarText.Contains("&") Then Continue For
-            name.SimilarArtists.Add(similarText)
+            best.SimilarArtists.Add(similarText)
 
         Next
 
-        Return name
+        Return best
 
     End Function
 

@@ -10,16 +10,15 @@ Public Class StreamingUrlEntry
     ''' </summary>
     Public ReadOnly Property IsUnsupportedHost As Date?
         Get
-            Dim none As Date? = Nothing
             If Me.IsDirectUrl AndAlso Me.ResolveUrl().Contains("preview.mp3") Then
-                Return none
+                Return Nothing
             End If
             Return Me.customTimeout
         End Get
     End Property
 
-    Public Sub New(url As String, interalNameSelector As Func(Of String, String))
-        MyBase.New(url, interalNameSelector)
+    Public Sub New(url As String, resolver As Func(Of String, String))
+        MyBase.New(url, resolver)
         Me.noDrm = False
     End Sub
 
@@ -32,18 +31,18 @@ Public Class StreamingUrlEntry
     ''' time, at least 1 ms. For example, 5000 ms gives 50 ms sleeps, and progress rises about 0.01
     ''' per step, capped at 1.
     ''' </summary>
-    Public Shared Sub WaitForExpiry(c As ProgressOperation, dt As Date?)
-        If dt.HasValue = False Then Return
-        Dim millis = (dt.Value - Date.UtcNow).TotalMilliseconds
+    Public Shared Sub WaitForExpiry(operation As ProgressOperation, waitUntil As Date?)
+        If waitUntil.HasValue = False Then Return
+        Dim millis = (waitUntil.Value - Date.UtcNow).TotalMilliseconds
         If millis < 0 Then Return
-        c.SetEnabled(True)
-        c.SetActive(True)
+        operation.SetEnabled(True)
+        operation.SetActive(True)
         Dim slept As Int32 = 0
         Do While slept < millis
             Dim todo = Math.Max(millis / 100, 1)
             System.Threading.Thread.Sleep(CInt(todo))
             slept += todo
-            c.SetProgress(CSng(Math.Min(slept / millis, 1)))
+            operation.SetProgress(CSng(Math.Min(slept / millis, 1)))
         Loop
 
     End Sub
@@ -72,7 +71,7 @@ Public Class StreamingUrlEntry
         Return match
     End Function
 
-    Protected Overloads Function ResolveUrl(owner As System.Windows.Forms.IWin32Window, clipboardOriented As Boolean) As String
+    Protected Overloads Function ResolveUrl(owner As System.Windows.Forms.IWin32Window, waitForTimeout As Boolean) As String
         ' A direct URL with no timeout, or a passed one, resolves without showing the progress
         ' dialog. A timeout still missing is fixed first, so a first play waits for it too.
         If Me.IsDirectUrl Then
@@ -82,20 +81,20 @@ Public Class StreamingUrlEntry
             End If
         End If
 
-        Dim t As AsyncOperationBase
-        ' Only the clipboard-oriented path waits for the timeout. The plain path just resolves.
-        If clipboardOriented Then
-            t = New ProgressFunctionOperation(Of String)(AddressOf PlayUrlSelectorFromClipboard)
+        Dim operation As AsyncOperationBase
+        ' Only the waiting path waits for the timeout. The plain path just resolves.
+        If waitForTimeout Then
+            operation = New ProgressFunctionOperation(Of String)(AddressOf ResolveUrlAfterTimeout)
         Else
-            t = New FunctionOperation(Of String)(Function() Me.ResolveUrl())
+            operation = New FunctionOperation(Of String)(Function() Me.ResolveUrl())
         End If
 
-        ProgressDialog.ShowProgress(StringResources.RetrievingFullUrl, t, owner)
-        ' Every path other than t.IsSucceeded() returns Nothing, and callers then stop.
-        If t.IsSucceeded() Then Return DirectCast(t, IResultBox(Of String)).GetResult()
-        If t.HasError() Then
-            Bootstrap.Context.AnonymousReportingManager.ReportError(StringResources.GetSongFullUrlError, t.GetError(), Nothing)
-            Bootstrap.LogStat("FullUrlErr", New Object() {Me.RawUrl, SearchEngine.InternalName, t.GetError().Message})
+        ProgressDialog.ShowProgress(StringResources.RetrievingFullUrl, operation, owner)
+        ' Every path other than operation.IsSucceeded() returns Nothing, and callers then stop.
+        If operation.IsSucceeded() Then Return DirectCast(operation, IResultBox(Of String)).GetResult()
+        If operation.HasError() Then
+            Bootstrap.Context.AnonymousReportingManager.ReportError(StringResources.GetSongFullUrlError, operation.GetError(), Nothing)
+            Bootstrap.LogStat("FullUrlErr", New Object() {Me.RawUrl, SearchEngine.InternalName, operation.GetError().Message})
             Return Nothing
         End If
         Return Nothing
@@ -123,13 +122,13 @@ Public Class StreamingUrlEntry
     End Sub
 
 
-    Private Function PlayUrlSelectorFromClipboard(t As ProgressFunctionOperation(Of String)) As String
+    Private Function ResolveUrlAfterTimeout(operation As ProgressFunctionOperation(Of String)) As String
         ' WaitForExpiry enables the operation again once a wait is needed.
-        t.SetActive(True)
-        t.SetEnabled(False)
+        operation.SetActive(True)
+        operation.SetEnabled(False)
         Dim url = ResolveUrl()
 
-        WaitForExpiry(t, Me.IsUnsupportedHost)
+        WaitForExpiry(operation, Me.IsUnsupportedHost)
 
 
         Return url
