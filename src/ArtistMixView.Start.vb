@@ -12,7 +12,7 @@ Partial Public Class ArtistMixView
         Me._historyForm = historyForm
         Me.ArtistLink.Text = artistName
         ' TrackTitle reads these to keep the artist's own words out of the titles it compares.
-        Me._relatedTags = TextTokenizer.SplitWords(artistName)
+        Me._artistNameWords = TextTokenizer.SplitWords(artistName)
 
         Me._player = New WindowsMediaPlayer()
         AddHandler Me._player.PlayStateChange, AddressOf Me.Player_PlayStateChange

@@ -98,7 +98,7 @@ Partial Public Class ArtistMixView
     Private _wordCounts As Dictionary(Of String, Integer)
     Friend _currentTrack As TrackTitle
     Private _player As WindowsMediaPlayer
-    Private _relatedTags As String()
+    Private _artistNameWords As String()
     Private ReadOnly _triedTracks As New List(Of TrackTitle)
     Private ReadOnly _playedTracks As New List(Of TrackTitle)
     Private ReadOnly _playedWordCounts As New Dictionary(Of String, Integer)
@@ -125,9 +125,9 @@ Partial Public Class ArtistMixView
     Private Sub OnZuneInfoCompleted(ByVal operation As AsyncOperationBase)
         Dim zuneOperation As FunctionOperation(Of ZuneArtistInfo) = DirectCast(operation, FunctionOperation(Of ZuneArtistInfo))
         If zuneOperation.IsSucceeded() Then
-            Dim m_Result As ZuneArtistInfo = zuneOperation.GetResult()
-            Me.ArtistPictureBox.ImageLocation = m_Result.ImageUrl
-            Me.ArtistDescriptionLabel.Text = m_Result.Summary
+            Dim info As ZuneArtistInfo = zuneOperation.GetResult()
+            Me.ArtistPictureBox.ImageLocation = info.ImageUrl
+            Me.ArtistDescriptionLabel.Text = info.Summary
             Me._artistInfoSource = 2
         End If
     End Sub
@@ -143,24 +143,24 @@ Partial Public Class ArtistMixView
             zuneOperation.StartOnCurrentContext()
             Return
         End If
-        Dim m_Result As ArtistResult = artistOperation.GetResult()
-        Me._artistTags = m_Result.Tags
+        Dim artist As ArtistResult = artistOperation.GetResult()
+        Me._artistTags = artist.Tags
         ' A current title that contains any artist tag is skipped. IsCandidate already excludes
         ' such titles from later picks.
         If Me._currentTrack IsNot Nothing AndAlso Me._currentTrack.ContainsAnyWord(Me._artistTags) Then
             Me.PlayNext()
         End If
         ' Set artist image and description
-        Me.ArtistPictureBox.ImageLocation = m_Result.ImageUrl
-        Me.ArtistDescriptionLabel.Text = m_Result.Summary
+        Me.ArtistPictureBox.ImageLocation = artist.ImageUrl
+        Me.ArtistDescriptionLabel.Text = artist.Summary
         Me._artistInfoSource = 1
         ' Fill similar artists list
-        If Not m_Result.SimilarArtists.Any() Then
+        If Not artist.SimilarArtists.Any() Then
             Return
         End If
         Dim headerLabel As New Label With {.Text = StringResources.ArtistSearchSimilarArtists(), .AutoSize = True, .Margin = New Padding(0)}
         Me.SimilarArtistsPanel.Controls.Add(headerLabel)
-        For Each similarArtist As String In m_Result.SimilarArtists
+        For Each similarArtist As String In artist.SimilarArtists
             Dim link As New ClickableLink With {.AutoSize = True, .Margin = New Padding(0, 0, 5, 0), .Text = similarArtist}
             AddHandler link.MouseUp,
                 Sub(sender As Object, e2 As MouseEventArgs)
@@ -190,9 +190,9 @@ Partial Public Class ArtistMixView
         Next
     End Sub
 
-    Public ReadOnly Property RelatedTags() As String()
+    Public ReadOnly Property ArtistNameWords() As String()
         Get
-            Return Me._relatedTags
+            Return Me._artistNameWords
         End Get
     End Property
 
@@ -310,13 +310,13 @@ Partial Public Class ArtistMixView
             Me._urlOperation.Cancel()
             Me._urlOperation = Nothing
         End If
-        Dim credits As String
+        Dim bitrateText As String
         If ep.Source.Bitrate = 0 Then
-            credits = "(Unknown)"
+            bitrateText = "(Unknown)"
         Else
-            credits = ep.Source.Bitrate.ToString() & " kbps"
+            bitrateText = ep.Source.Bitrate.ToString() & " kbps"
         End If
-        Me.BitrateLabel.Text = credits
+        Me.BitrateLabel.Text = bitrateText
         Me.SearchEngineLabel.Text = ep.Source.SearchEngine.DisplayName
         Me._currentTrack = ep
         Me._lowQualitySkipped = False
@@ -346,16 +346,16 @@ Partial Public Class ArtistMixView
     End Sub
 
     Private Sub OnUrlResolved(ByVal sender As BackgroundOperation, ByVal ep As TrackTitle)
-        Dim prVar As FunctionOperation(Of String) = DirectCast(sender, FunctionOperation(Of String))
-        If prVar.IsFailed() Then
+        Dim operation As FunctionOperation(Of String) = DirectCast(sender, FunctionOperation(Of String))
+        If operation.IsFailed() Then
             Return
         End If
-        If prVar.HasError() Then
+        If operation.HasError() Then
             Me.TryAnotherVersion()
         End If
         ' Only a succeeded lookup starts playback. A failed one leaves the view waiting.
-        If prVar.IsSucceeded() Then
-            Me.StartPlayback(ep, prVar.GetResult())
+        If operation.IsSucceeded() Then
+            Me.StartPlayback(ep, operation.GetResult())
         End If
     End Sub
 
@@ -404,25 +404,24 @@ Partial Public Class ArtistMixView
         If Me._statusTimer IsNot Nothing Then
             Me._statusTimer.Dispose()
         End If
-        Dim text As String = "ArtistMix"
         ' Positions 0 to 13 form a fixed record layout. A new field means growing the array and
         ' appending at the end.
-        Dim objArray1 As Object() = New Object(14 - 1) {}
-        objArray1(0) = Me._artistName
-        objArray1(1) = Me._triedTracks.Count
-        objArray1(2) = Me._playedTracks.Count
-        objArray1(3) = Me._downloadCount
-        objArray1(4) = Me._historyDownloadCount
-        objArray1(5) = Me._historyPlayCount
-        objArray1(6) = Me._loadingSkipCount
-        objArray1(7) = Me._playingSkipCount
-        objArray1(8) = Me._artistInfoSource
-        objArray1(9) = If(Me._artistTags Is Nothing, String.Empty, String.Join(" ", Me._artistTags))
-        objArray1(10) = Me._timeoutCount
-        objArray1(11) = Me._otherVersionCount
-        objArray1(12) = Me._versionSwitchCount
-        objArray1(13) = Bootstrap.Settings.AlwaysUseStreamingProxy
-        Bootstrap.LogStat(text, objArray1)
+        Dim fields As Object() = New Object(14 - 1) {}
+        fields(0) = Me._artistName
+        fields(1) = Me._triedTracks.Count
+        fields(2) = Me._playedTracks.Count
+        fields(3) = Me._downloadCount
+        fields(4) = Me._historyDownloadCount
+        fields(5) = Me._historyPlayCount
+        fields(6) = Me._loadingSkipCount
+        fields(7) = Me._playingSkipCount
+        fields(8) = Me._artistInfoSource
+        fields(9) = If(Me._artistTags Is Nothing, String.Empty, String.Join(" ", Me._artistTags))
+        fields(10) = Me._timeoutCount
+        fields(11) = Me._otherVersionCount
+        fields(12) = Me._versionSwitchCount
+        fields(13) = Bootstrap.Settings.AlwaysUseStreamingProxy
+        Bootstrap.LogStat("ArtistMix", fields)
     End Sub
 
     Private Sub HistoryButton_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles HistoryButton.MouseDown
@@ -534,10 +533,10 @@ Partial Public Class ArtistMixView
             Me.CurrentState = PlaybackState.Starting
         End If
         If status = WMPPlayState.wmppsMediaEnded Then
-            ' ReleaseDate is filled with the first-play time below when it was empty. A stream
+            ' FirstPlayedAt is filled with the first-play time below when it was empty. A stream
             ' that ends less than 3 seconds after that is treated as broken, not finished.
-            If Me._currentTrack IsNot Nothing AndAlso Me._currentTrack.ReleaseDate.HasValue Then
-                Dim dt As TimeSpan = DateTime.UtcNow - Me._currentTrack.ReleaseDate.Value
+            If Me._currentTrack IsNot Nothing AndAlso Me._currentTrack.FirstPlayedAt.HasValue Then
+                Dim dt As TimeSpan = DateTime.UtcNow - Me._currentTrack.FirstPlayedAt.Value
                 If dt.TotalSeconds < 3 Then
                     Me.TryAnotherVersion()
                     Return
@@ -560,12 +559,12 @@ Partial Public Class ArtistMixView
             ' player reports as playing is therefore not timed out.
             Me._statusTimer.Stop()
             ' Only the first time a track starts playing is it recorded
-            If Me._currentTrack.IsHidden Then
+            If Me._currentTrack.HasStartedPlaying Then
                 Return
             End If
-            Me._currentTrack.IsHidden = True
-            If Not Me._currentTrack.ReleaseDate.HasValue Then
-                Me._currentTrack.ReleaseDate = DateTime.UtcNow
+            Me._currentTrack.HasStartedPlaying = True
+            If Not Me._currentTrack.FirstPlayedAt.HasValue Then
+                Me._currentTrack.FirstPlayedAt = DateTime.UtcNow
             End If
             ' A track already flagged as low quality starts playing but is not put in history or
             ' counted as played.
@@ -588,10 +587,10 @@ Partial Public Class ArtistMixView
     End Sub
 
     Private Sub AddHistoryItem(ByVal ep As TrackTitle)
-        Dim podcastname As New ToolStripMenuItem(ep.Source.Name)
-        Dim downloaditem As New ToolStripMenuItem(StringResources.ContextPlay())
-        downloaditem.Font = New System.Drawing.Font(downloaditem.Font, FontStyle.Bold)
-        AddHandler downloaditem.Click,
+        Dim titleItem As New ToolStripMenuItem(ep.Source.Name)
+        Dim playItem As New ToolStripMenuItem(StringResources.ContextPlay())
+        playItem.Font = New System.Drawing.Font(playItem.Font, FontStyle.Bold)
+        AddHandler playItem.Click,
             Sub(sender As Object, e2 As EventArgs)
                 Me._historyPlayCount += 1
                 Me.PlayFromHistory(ep)
@@ -599,24 +598,24 @@ Partial Public Class ArtistMixView
 
         ' Clicking the title replays the track as the Play item does. It closes the menu
         ' explicitly first.
-        AddHandler podcastname.Click,
+        AddHandler titleItem.Click,
             Sub(sender As Object, e2 As EventArgs)
                 Me.HistoryMenu.Close()
                 Me._historyPlayCount += 1
                 Me.PlayFromHistory(ep)
             End Sub
 
-        Dim artistnameitem As New ToolStripMenuItem(StringResources.ContextDownload())
-        artistnameitem.Tag = ep
-        AddHandler artistnameitem.Click,
+        Dim downloadItem As New ToolStripMenuItem(StringResources.ContextDownload())
+        downloadItem.Tag = ep
+        AddHandler downloadItem.Click,
             Sub(sender As Object, e2 As EventArgs)
                 Me._historyDownloadCount += 1
                 ep.Source.Download(Me)
             End Sub
 
-        podcastname.DropDownItems.Add(downloaditem)
-        podcastname.DropDownItems.Add(artistnameitem)
-        Me.HistoryMenu.Items.Add(podcastname)
+        titleItem.DropDownItems.Add(playItem)
+        titleItem.DropDownItems.Add(downloadItem)
+        Me.HistoryMenu.Items.Add(titleItem)
         Me.HistoryButton.Visible = True
     End Sub
 
@@ -639,11 +638,11 @@ Partial Public Class ArtistMixView
     End Sub
 
     Private Sub UnmarkPlayed(ByVal ep As TrackTitle)
-        If Not ep.IsCompilation Then
+        If Not ep.IsCountedAsPlayed Then
             Return
         End If
 
-        ep.IsCompilation = False
+        ep.IsCountedAsPlayed = False
 
         For Each k As String In ep.TitleWords
             ' Each key exists, because MarkPlayed added every word of this title.
@@ -659,13 +658,13 @@ Partial Public Class ArtistMixView
     End Sub
 
     Private Sub MarkPlayed(ByVal ep As TrackTitle)
-        ' IsCompilation works here as the "counted as played" flag. It keeps MarkPlayed and
-        ' UnmarkPlayed paired, so counts never go up or down twice.
-        If ep.IsCompilation Then
+        ' IsCountedAsPlayed keeps MarkPlayed and UnmarkPlayed paired, so counts never go up or
+        ' down twice.
+        If ep.IsCountedAsPlayed Then
             Return
         End If
 
-        ep.IsCompilation = True
+        ep.IsCountedAsPlayed = True
 
         Dim n As Integer
         ' Words are read from _currentTrack, not ep, so ep must be the current track, as it is at

@@ -2,15 +2,15 @@ Public Class TrackTitle
     Private Shared ReadOnly ConnectorWords() As String = New String() {"feat", "ft", "remix", "rmx", "dj", "vs", "and"}
     Private Shared ReadOnly Separators() As String = New String() {" - ", "-"}
 
-    Public IsHidden, IsCompilation As Boolean
-    Public ReleaseDate As DateTime?
+    Public HasStartedPlaying, IsCountedAsPlayed As Boolean
+    Public FirstPlayedAt As DateTime?
 
     Private artistView As ArtistMixView
 
     Public Sub New(ByVal item As UrlSource, ByVal artist As ArtistMixView)
         Source = item
         Me.artistView = artist
-        Dim artistWords() As String = artist.RelatedTags()
+        Dim artistWords() As String = artist.ArtistNameWords()
         Dim excludedWords() As String = Nothing
 
         If item.Artist IsNot Nothing Then
