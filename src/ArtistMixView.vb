@@ -243,16 +243,16 @@ Partial Public Class ArtistMixView
         Return count
     End Function
 
-    Private Function IsCandidate(ByVal ep As TrackTitle) As Boolean
+    Private Function IsCandidate(ByVal track As TrackTitle) As Boolean
         ' Bitrate 0 or Duration 0 means the value is unknown, and such tracks are still accepted.
         ' Known values must be at least 120 kbps and 70 seconds. Keys are compared by JoinedWords,
         ' so once a title is marked played, every copy of it from any source is excluded, not just
         ' the one track.
-        Return (Not Me._triedTracks.Contains(ep)) AndAlso
-               (ep.Source.Bitrate = 0 OrElse ep.Source.Bitrate >= 120) AndAlso
-               ((ep.Source.Duration.Ticks = 0 OrElse ep.Source.Duration.TotalSeconds >= 70) AndAlso
-                (Not Me._playedKeys.Contains(ep.JoinedWords)) AndAlso
-                (Not ep.ContainsAnyWord(Me._artistTags)))
+        Return (Not Me._triedTracks.Contains(track)) AndAlso
+               (track.Source.Bitrate = 0 OrElse track.Source.Bitrate >= 120) AndAlso
+               ((track.Source.Duration.Ticks = 0 OrElse track.Source.Duration.TotalSeconds >= 70) AndAlso
+                (Not Me._playedKeys.Contains(track.JoinedWords)) AndAlso
+                (Not track.ContainsAnyWord(Me._artistTags)))
     End Function
 
     Private Class ScoredTrack
@@ -270,20 +270,20 @@ Partial Public Class ArtistMixView
     ''' matching words, WordsScore 0.5 and Relevance 30 give 20 + 2 + 0.3 = 22.3. This is how
     ''' TryAnotherVersion ranks copies of the same title first.
     ''' </summary>
-    Private Shared Function ScoreTrack(ByVal ep As TrackTitle, ByVal queryWords As String()) As ScoredTrack
+    Private Shared Function ScoreTrack(ByVal track As TrackTitle, ByVal queryWords As String()) As ScoredTrack
         Dim score As Double = 0
         If queryWords IsNot Nothing Then
-            score += 10 * queryWords.Count(Function(word) ep.TitleWords.Contains(word))
+            score += 10 * queryWords.Count(Function(word) track.TitleWords.Contains(word))
         End If
-        score += 4 * ep.WordsScore
-        score += 0.01 * ep.Source.Relevance
-        If TypeOf ep.Source.SearchEngine Is SocBaySearch Then
+        score += 4 * track.WordsScore
+        score += 0.01 * track.Source.Relevance
+        If TypeOf track.Source.SearchEngine Is SocBaySearch Then
             score -= 0.4
         End If
-        If TypeOf ep.Source.SearchEngine Is ProstoPleerSearch Then
+        If TypeOf track.Source.SearchEngine Is ProstoPleerSearch Then
             score -= 0.4
         End If
-        Return New ScoredTrack(ep, score)
+        Return New ScoredTrack(track, score)
     End Function
 
     Private Function GetCandidates(ByVal queryWords As String()) As List(Of ScoredTrack)
@@ -291,7 +291,7 @@ Partial Public Class ArtistMixView
         SyncLock Me._lock
             ' Taken under the lock because OnSearchValueChanged adds to _tracks. OrderByDescending
             ' is stable, so tied scores keep the order the tracks were found in.
-            result = Me._tracks.Where(Function(ep) Me.IsCandidate(ep)).Select(Function(ep) ScoreTrack(ep, queryWords)).OrderByDescending(Function(scored) scored.Score).ToList()
+            result = Me._tracks.Where(Function(track) Me.IsCandidate(track)).Select(Function(track) ScoreTrack(track, queryWords)).OrderByDescending(Function(scored) scored.Score).ToList()
         End SyncLock
         Return result
     End Function
@@ -304,48 +304,48 @@ Partial Public Class ArtistMixView
         Me.PlayNext()
     End Sub
 
-    Private Sub PlayTrack(ByVal ep As TrackTitle)
+    Private Sub PlayTrack(ByVal track As TrackTitle)
         ' Cancelling keeps a late lookup result from starting a track that is no longer current.
         If Me._urlOperation IsNot Nothing Then
             Me._urlOperation.Cancel()
             Me._urlOperation = Nothing
         End If
         Dim bitrateText As String
-        If ep.Source.Bitrate = 0 Then
+        If track.Source.Bitrate = 0 Then
             bitrateText = "(Unknown)"
         Else
-            bitrateText = ep.Source.Bitrate.ToString() & " kbps"
+            bitrateText = track.Source.Bitrate.ToString() & " kbps"
         End If
         Me.BitrateLabel.Text = bitrateText
-        Me.SearchEngineLabel.Text = ep.Source.SearchEngine.DisplayName
-        Me._currentTrack = ep
+        Me.SearchEngineLabel.Text = track.Source.SearchEngine.DisplayName
+        Me._currentTrack = track
         Me._lowQualitySkipped = False
         Me._actualBitrate = 0
         Me.DownloadButton.Visible = True
-        Me.FileNameLabel.Text = ep.Source.Name
+        Me.FileNameLabel.Text = track.Source.Name
         ' Recorded before the URL lookup, so a failed or retried lookup never selects the same
         ' track again.
-        Me._triedTracks.Add(ep)
-        If ep.Source.HasNoResolver() Then
-            Me.StartPlayback(ep, ep.Source.ResolveUrl())
+        Me._triedTracks.Add(track)
+        If track.Source.HasNoResolver() Then
+            Me.StartPlayback(track, track.Source.ResolveUrl())
         Else
-            Me.UrlLabel.Text = ep.Source.Host & " (retrieving full url)"
+            Me.UrlLabel.Text = track.Source.Host & " (retrieving full url)"
             Me.CurrentState = PlaybackState.ResolvingUrl
-            Me._urlOperation = New FunctionOperation(Of String)(Function(op) ep.Source.ResolveUrl())
-            ' The lambda captures ep, so the result always plays the track it was fetched for.
-            AddHandler Me._urlOperation.Completed, Sub(op) Me.OnUrlResolved(op, ep)
+            Me._urlOperation = New FunctionOperation(Of String)(Function(op) track.Source.ResolveUrl())
+            ' The lambda captures track, so the result always plays the track it was fetched for.
+            AddHandler Me._urlOperation.Completed, Sub(op) Me.OnUrlResolved(op, track)
             Me._urlOperation.StartOnCurrentContext()
         End If
     End Sub
 
-    Private Sub StartPlayback(ByVal ep As TrackTitle, ByVal url As String)
+    Private Sub StartPlayback(ByVal track As TrackTitle, ByVal url As String)
         Me.UrlLabel.Text = url
         Me.CurrentState = PlaybackState.Starting
         Me._player.URL = StreamingProxy.ResolveStreamUrl(Me.Name, url)
         Me._player.controls.play()
     End Sub
 
-    Private Sub OnUrlResolved(ByVal sender As BackgroundOperation, ByVal ep As TrackTitle)
+    Private Sub OnUrlResolved(ByVal sender As BackgroundOperation, ByVal track As TrackTitle)
         Dim operation As FunctionOperation(Of String) = DirectCast(sender, FunctionOperation(Of String))
         If operation.IsFailed() Then
             Return
@@ -355,7 +355,7 @@ Partial Public Class ArtistMixView
         End If
         ' Only a succeeded lookup starts playback. A failed one leaves the view waiting.
         If operation.IsSucceeded() Then
-            Me.StartPlayback(ep, operation.GetResult())
+            Me.StartPlayback(track, operation.GetResult())
         End If
     End Sub
 
@@ -546,9 +546,9 @@ Partial Public Class ArtistMixView
             Return
         End If
         If status = WMPPlayState.wmppsReady AndAlso Me._queuedTrack IsNot Nothing Then
-            Dim ep As TrackTitle = Me._queuedTrack
+            Dim track As TrackTitle = Me._queuedTrack
             Me._queuedTrack = Nothing
-            Me.PlayTrack(ep)
+            Me.PlayTrack(track)
         End If
         If status = WMPPlayState.wmppsPlaying Then
             Me.CurrentState = PlaybackState.Playing
@@ -586,14 +586,14 @@ Partial Public Class ArtistMixView
         Me.TryAnotherVersion()
     End Sub
 
-    Private Sub AddHistoryItem(ByVal ep As TrackTitle)
-        Dim titleItem As New ToolStripMenuItem(ep.Source.Name)
+    Private Sub AddHistoryItem(ByVal track As TrackTitle)
+        Dim titleItem As New ToolStripMenuItem(track.Source.Name)
         Dim playItem As New ToolStripMenuItem(StringResources.ContextPlay())
         playItem.Font = New System.Drawing.Font(playItem.Font, FontStyle.Bold)
         AddHandler playItem.Click,
             Sub(sender As Object, e2 As EventArgs)
                 Me._historyPlayCount += 1
-                Me.PlayFromHistory(ep)
+                Me.PlayFromHistory(track)
             End Sub
 
         ' Clicking the title replays the track as the Play item does. It closes the menu
@@ -602,15 +602,15 @@ Partial Public Class ArtistMixView
             Sub(sender As Object, e2 As EventArgs)
                 Me.HistoryMenu.Close()
                 Me._historyPlayCount += 1
-                Me.PlayFromHistory(ep)
+                Me.PlayFromHistory(track)
             End Sub
 
         Dim downloadItem As New ToolStripMenuItem(StringResources.ContextDownload())
-        downloadItem.Tag = ep
+        downloadItem.Tag = track
         AddHandler downloadItem.Click,
             Sub(sender As Object, e2 As EventArgs)
                 Me._historyDownloadCount += 1
-                ep.Source.Download(Me)
+                track.Source.Download(Me)
             End Sub
 
         titleItem.DropDownItems.Add(playItem)
@@ -619,8 +619,8 @@ Partial Public Class ArtistMixView
         Me.HistoryButton.Visible = True
     End Sub
 
-    Private Sub PlayFromHistory(ByVal ep As TrackTitle)
-        Me.PlayTrack(ep)
+    Private Sub PlayFromHistory(ByVal track As TrackTitle)
+        Me.PlayTrack(track)
     End Sub
 
     Private Sub DownloadButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DownloadButton.Click
@@ -637,38 +637,38 @@ Partial Public Class ArtistMixView
         ShellLauncher.OpenInBrowser("http://www.bing.com/search?q=" & Uri.EscapeDataString(Me._artistName) & "&setmkt=en-us")
     End Sub
 
-    Private Sub UnmarkPlayed(ByVal ep As TrackTitle)
-        If Not ep.IsCountedAsPlayed Then
+    Private Sub UnmarkPlayed(ByVal track As TrackTitle)
+        If Not track.IsCountedAsPlayed Then
             Return
         End If
 
-        ep.IsCountedAsPlayed = False
+        track.IsCountedAsPlayed = False
 
-        For Each k As String In ep.TitleWords
+        For Each k As String In track.TitleWords
             ' Each key exists, because MarkPlayed added every word of this title.
             Me._playedWordCounts(k) -= 1
         Next
 
         ' Remove track from already played tracks
-        Me._playedKeys.Remove(ep.JoinedWords)
+        Me._playedKeys.Remove(track.JoinedWords)
 
         SyncLock Me._lock
         End SyncLock
 
     End Sub
 
-    Private Sub MarkPlayed(ByVal ep As TrackTitle)
+    Private Sub MarkPlayed(ByVal track As TrackTitle)
         ' IsCountedAsPlayed keeps MarkPlayed and UnmarkPlayed paired, so counts never go up or
         ' down twice.
-        If ep.IsCountedAsPlayed Then
+        If track.IsCountedAsPlayed Then
             Return
         End If
 
-        ep.IsCountedAsPlayed = True
+        track.IsCountedAsPlayed = True
 
         Dim n As Integer
-        ' Words are read from _currentTrack, not ep, so ep must be the current track, as it is at
-        ' the only call. UnmarkPlayed undoes these counts using ep's words.
+        ' Words are read from _currentTrack, not track, so track must be the current track, as it is at
+        ' the only call. UnmarkPlayed undoes these counts using track's words.
         For Each k As String In Me._currentTrack.TitleWords
             n = 0
             If Me._playedWordCounts.TryGetValue(k, n) Then
@@ -679,7 +679,7 @@ Partial Public Class ArtistMixView
         Next
 
         ' Add track to already played tracks
-        Me._playedKeys.Add(ep.JoinedWords)
+        Me._playedKeys.Add(track.JoinedWords)
 
         SyncLock Me._lock
         End SyncLock
