@@ -200,7 +200,7 @@ Partial Public Class ArtistMixView
         If TypeOf value Is LibraryCollection Then
             SyncLock Me._lock
                 For Each result As SearchResult In DirectCast(value, LibraryCollection).Items
-                    If TypeOf result Is UrlSource AndAlso Not TypeOf result Is BeeMp3Source AndAlso result.HasNoQueryMatch Then
+                    If TypeOf result Is UrlSource AndAlso Not TypeOf result Is BeeMp3Source AndAlso result.MatchesAllQueryWords Then
                         Me._tracks.Add(New TrackTitle(DirectCast(result, UrlSource), Me))
                     End If
                 Next

@@ -229,7 +229,7 @@ Public Class AutoDownloadForm
         If TypeOf value Is LibraryCollection Then
             SyncLock Me.searchResults
                 For Each result As SearchResult In DirectCast(value, LibraryCollection).Items
-                    If TypeOf result Is UrlSource AndAlso result.HasNoQueryMatch Then
+                    If TypeOf result Is UrlSource AndAlso result.MatchesAllQueryWords Then
                         Me.searchResults.Add(DirectCast(result, UrlSource))
                     End If
                 Next

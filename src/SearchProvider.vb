@@ -111,7 +111,7 @@ Public MustInherit Class SearchProvider
     Public Sub Add(result As SearchResult, useReliability As Boolean)
         SearchResult.SetSearchEngine(result, Me)
         result.ComputeRelevance(useReliability)
-        If _strict AndAlso Not result.HasNoQueryMatch Then Return
+        If _strict AndAlso Not result.MatchesAllQueryWords Then Return
         _results.Add(result)
     End Sub
 

@@ -26,7 +26,7 @@ Public MustInherit Class SearchResult
     ''' <summary>
     ''' True when every query word appears in the name. ComputeRelevance sets it.
     ''' </summary>
-    Public HasNoQueryMatch As Boolean
+    Public MatchesAllQueryWords As Boolean
 
     Public MustOverride ReadOnly Property CanPreview As Boolean
     Public MustOverride ReadOnly Property CanPlay As Boolean
@@ -95,7 +95,7 @@ Public MustInherit Class SearchResult
         If wordCount = 0 Then wordCount = 1
         Dim nameWords = TextTokenizer.SplitWords(Name)
         missingWords = Enumerable.Count(_searchEngine.QueryWords, Function(word) Not nameWords.Contains(word))
-        HasNoQueryMatch = (missingWords = 0)
+        MatchesAllQueryWords = (missingWords = 0)
         ' Each missing query word costs a share of 80. For example, 1 of 3 words missing gives
         ' about -26.7.
         Relevance -= 80 * missingWords / wordCount
@@ -320,7 +320,7 @@ Public MustInherit Class SearchResult
         item.Tag = Me
         ' Settings() must not be Nothing here. Dark red marks rows where some query word is
         ' missing from the name.
-        If (Bootstrap.Settings().ShowSongStatsColors AndAlso Not HasNoQueryMatch) Then item.ForeColor = Color.DarkRed
+        If (Bootstrap.Settings().ShowSongStatsColors AndAlso Not MatchesAllQueryWords) Then item.ForeColor = Color.DarkRed
         ' Subitems added by the subclass come before the relevance, speed, reliability and engine
         ' columns added below.
         ConfigureListItem(item)

@@ -13,8 +13,8 @@ Public Class SearchSession
 	Friend _extraCount2 As Integer = 0
 	Friend _extraCount3 As Integer = 0
 	Private _resultCount As Integer = 0
-	Private _noMatchCount As Integer = 0
-	Private _nonYouTubeNoMatchCount As Integer = 0
+	Private _fullMatchCount As Integer = 0
+	Private _nonYouTubeFullMatchCount As Integer = 0
 	Private _pending As Integer = 0
 	Private _states As New Dictionary(Of SearchProvider, EngineState)
 	
@@ -35,7 +35,7 @@ Public Class SearchSession
 		SyncLock Me._states
 			failedEngines = String.Join(";", Me._states.Keys.Where(Function(p) Me._states(p) = EngineState.Failed).Select(Function(p) p.InternalName).ToArray())
 		End SyncLock
-		Bootstrap.LogStat("SearchSession", New Object() {Me.IsCompleted(), (DateTime.UtcNow - Me._startTime).TotalSeconds, Me._words.Length, Me._extraCount3, Me._extraCount1, Me._extraCount2, Me._resultCount, Me._noMatchCount, Me._query, failedEngines, Me._nonYouTubeNoMatchCount})
+		Bootstrap.LogStat("SearchSession", New Object() {Me.IsCompleted(), (DateTime.UtcNow - Me._startTime).TotalSeconds, Me._words.Length, Me._extraCount3, Me._extraCount1, Me._extraCount2, Me._resultCount, Me._fullMatchCount, Me._query, failedEngines, Me._nonYouTubeFullMatchCount})
 	End Sub
 	
 	Public ReadOnly Property TotalSize() As Integer
@@ -127,7 +127,7 @@ Public Class SearchSession
 		Dim remaining As Integer
 		Dim state As EngineState
 		Dim results As LibraryCollection
-		Dim noMatchCount As Integer
+		Dim fullMatchCount As Integer
 		If provider.HasError() Then
 			state = EngineState.Failed
 		Else
@@ -135,10 +135,10 @@ Public Class SearchSession
 			state = If(results.Count <> 0, EngineState.HasResults, EngineState.NoResults)
 			If Not Me.IsFailed() Then
 				Interlocked.Add(Me._resultCount, results.Count)
-				noMatchCount = results.Items.Where(Function(r As SearchResult) r.HasNoQueryMatch).Count()
-				Interlocked.Add(Me._noMatchCount, noMatchCount)
+				fullMatchCount = results.Items.Where(Function(r As SearchResult) r.MatchesAllQueryWords).Count()
+				Interlocked.Add(Me._fullMatchCount, fullMatchCount)
 				If Not TypeOf provider Is YouTubeSearch Then
-					Interlocked.Add(Me._nonYouTubeNoMatchCount, noMatchCount)
+					Interlocked.Add(Me._nonYouTubeFullMatchCount, fullMatchCount)
 				End If
 				Me.RaiseValueChanged(results)
 			End If
@@ -151,7 +151,7 @@ Public Class SearchSession
 		If Not Me.IsFailed() Then
 			Me.RaiseValueChanged(Nothing)
 		End If
-		If Not Me.IsFailed() AndAlso Me._pending <= 2 AndAlso Me._nonYouTubeNoMatchCount < 8 Then
+		If Not Me.IsFailed() AndAlso Me._pending <= 2 AndAlso Me._nonYouTubeFullMatchCount < 8 Then
 			attribute = DirectCast(GetType(TinySongSearch).GetCustomAttributes(GetType(EngineAttribute), False)(0), EngineAttribute)
 			If Interlocked.Increment(Me._tinySongStarted) = 1 AndAlso Bootstrap.IsEngineEnabled(attribute.EngineId) AndAlso Not Bootstrap.Settings.ContainsInstantFix(attribute.EngineId) Then
 				Me.StartEngine(GetType(TinySongSearch))

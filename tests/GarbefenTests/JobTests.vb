@@ -25,7 +25,7 @@ Public Class JobTests
         Dim prosto = results.OfType(Of UrlSource).First(Function(r) TypeOf r.SearchEngine Is ProstoPleerSearch)
         Assert.Equal(192, prosto.Bitrate)
         Assert.Equal(320, prosto.Duration.TotalSeconds)
-        Assert.All(results, Sub(r) Assert.True(r.HasNoQueryMatch, r.Name))
+        Assert.All(results, Sub(r) Assert.True(r.MatchesAllQueryWords, r.Name))
     End Sub
 
     <Fact>
@@ -63,7 +63,7 @@ Public Class JobTests
         StartProgram()
         Dim video = DirectCast(HistoryForm.ListVideoLink("http://www.youtube.com/watch?v=GbF00000021").Items.Single(), PreviewableResult)
         Assert.Equal("Michael Jackson - Billie Jean", video.Name)
-        Assert.True(video.HasNoQueryMatch)
+        Assert.True(video.MatchesAllQueryWords)
         Assert.StartsWith("http://", video.Host)
     End Sub
 
