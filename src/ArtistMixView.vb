@@ -368,7 +368,7 @@ Partial Public Class ArtistMixView
         If session.HasError() Then
             Throw session.GetError()
         End If
-        If session.AllCompleted() Then
+        If session.AllFailed() Then
             Me.UserStatusLabel.Text = String.Empty
             Bootstrap.Context.AnonymousReportingManager.ShowMessageReport(StringResources.AllErrors(), Me)
             Return

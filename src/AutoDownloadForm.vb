@@ -214,7 +214,7 @@ Public Class AutoDownloadForm
         If Me.waitingForResults Then
             Me.TryStartDownload()
         End If
-        If search.AllCompleted Then
+        If search.AllFailed Then
             Bootstrap.Context.AnonymousReportingManager.ShowMessageReport(StringResources.AllErrors, Me)
             Me.Finish()
             Return

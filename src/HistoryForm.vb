@@ -220,8 +220,8 @@ Public Class HistoryForm
             Throw session.GetError()
         End If
         view.WaitVisible = False
-        Me.StatusLabel.Text = If(session.TotalSize = 0, StringResources.NoResults & " ", String.Empty) & session.Summary
-        If session.AllCompleted Then
+        Me.StatusLabel.Text = If(session.ResultCount = 0, StringResources.NoResults & " ", String.Empty) & session.Summary
+        If session.AllFailed Then
             Bootstrap.Context.AnonymousReportingManager.ShowMessageReport(StringResources.AllErrors, Me)
         End If
     End Sub

@@ -9,9 +9,9 @@ Public Class SearchSession
 		Failed = 2
 	End Enum
 	
-	Friend _extraCount1 As Integer = 0
-	Friend _extraCount2 As Integer = 0
-	Friend _extraCount3 As Integer = 0
+	Friend _downloadCount As Integer = 0
+	Friend _playCount As Integer = 0
+	Friend _previewCount As Integer = 0
 	Private _resultCount As Integer = 0
 	Private _fullMatchCount As Integer = 0
 	Private _nonYouTubeFullMatchCount As Integer = 0
@@ -35,10 +35,10 @@ Public Class SearchSession
 		SyncLock Me._states
 			failedEngines = String.Join(";", Me._states.Keys.Where(Function(p) Me._states(p) = EngineState.Failed).Select(Function(p) p.InternalName).ToArray())
 		End SyncLock
-		Bootstrap.LogStat("SearchSession", New Object() {Me.IsCompleted(), (DateTime.UtcNow - Me._startTime).TotalSeconds, Me._words.Length, Me._extraCount3, Me._extraCount1, Me._extraCount2, Me._resultCount, Me._fullMatchCount, Me._query, failedEngines, Me._nonYouTubeFullMatchCount})
+		Bootstrap.LogStat("SearchSession", New Object() {Me.IsCompleted(), (DateTime.UtcNow - Me._startTime).TotalSeconds, Me._words.Length, Me._previewCount, Me._downloadCount, Me._playCount, Me._resultCount, Me._fullMatchCount, Me._query, failedEngines, Me._nonYouTubeFullMatchCount})
 	End Sub
 	
-	Public ReadOnly Property TotalSize() As Integer
+	Public ReadOnly Property ResultCount() As Integer
 		Get
 			Return Me._resultCount
 		End Get
@@ -61,7 +61,7 @@ Public Class SearchSession
 		End SyncLock
 	End Function
 	
-	Public ReadOnly Property AllCompleted() As Boolean
+	Public ReadOnly Property AllFailed() As Boolean
 		Get
 			If Not Me.IsCompleted() Then
 				Throw New Exception("Not completed yet")

@@ -65,14 +65,14 @@ Public Class SongsSearchView
     Public Sub OpenSelected()
         ' Session is Nothing under the parameterless constructor; the counters are then skipped.
         If Me.Session IsNot Nothing Then
-            Me.Session._extraCount1 += 1
+            Me.Session._downloadCount += 1
         End If
         ' Requires a selection; SelectedResult is Nothing otherwise.
         SelectedResult.Preview(Me)
     End Sub
     Private Sub DownloadFile()
         If Me.Session IsNot Nothing Then
-            Me.Session._extraCount2 += 1
+            Me.Session._playCount += 1
         End If
         ' Changes is set only by the two-argument constructor.
         Me.Changes.StopPreview()
@@ -80,7 +80,7 @@ Public Class SongsSearchView
     End Sub
     Private Sub AddFile()
         If Me.Session IsNot Nothing Then
-            Me.Session._extraCount3 += 1
+            Me.Session._previewCount += 1
         End If
         SelectedResult.Enqueue(Me.Changes)
     End Sub
