@@ -10,7 +10,7 @@ Public Class BeeMp3Search
 
         For Each s In spl
             Dim title As String = HtmlSlicer.ReplaceAny(s.GetBetween(""" >", "</", False), True, New String() {".mp3", "mp3"}).Trim()
-            Dim date_ As String = ExtractBetween(s, "Send """, """ Ringtone")
+            Dim ringtoneTitle As String = ExtractBetween(s, "Send """, """ Ringtone")
             Dim artist As String = ExtractBetween(s, "&st=artist"">", "<")
             ' A 32-character title with no spaces and at least one digit is cleared, leaving the
             ' track without a Name.
@@ -18,7 +18,7 @@ Public Class BeeMp3Search
             Dim ws As New BeeMp3Source("http://beemp3.com/download.php" & s.Between("href=""download.php", """", False))
             ws.Name = title
             ' Title gets the text between 'Send "' and '" Ringtone', not the file title.
-            ws.Title = date_
+            ws.Title = ringtoneTitle
             ws.Artist = artist
             ws.Album = ExtractBetween(s, "&st=album"">", "<")
             ws.Year = ExtractBetween(s, "Year: <span>", "<")

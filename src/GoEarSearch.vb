@@ -14,11 +14,11 @@ Public Class GoEarSearch
 
             ' The pagination entry is not a song.
             If song.Contains("Next >></font>") Then Continue For
-            Dim album As String = song.GetBetween("<span class=""group"">", "</span>", False)
+            Dim artist As String = song.GetBetween("<span class=""group"">", "</span>", False)
             Dim name As String = song.GetBetween("<span class=""song"">", "</span>", False)
             ' The stored URL is the song page; GetSongUrl is handed along to turn it into a stream
             ' path.
-            Add(New UrlSource("http://www.goear.com/" & song.GetBetween("href=""", """", False), AddressOf GetSongUrl) With {.Artist = album, .Title = name}, False)
+            Add(New UrlSource("http://www.goear.com/" & song.GetBetween("href=""", """", False), AddressOf GetSongUrl) With {.Artist = artist, .Title = name}, False)
 
         Next song
 

@@ -104,10 +104,8 @@ Public MustInherit Class SearchResult
         ' extra words against 2 query words gives -4.
         Relevance -= 4 * extraWords / wordCount
         If TypeOf Me Is PreviewableResult Then
-            Dim previewable = CType(Me, PreviewableResult)
-            ' previewable is Me, so this changes the same Relevance. The keyword checks are
-            ' substring matches on the lower-cased name and they stack: "live remix" loses 7 + 15.
-            previewable.Relevance -= 17
+            ' The keyword checks are substring matches on the lower-cased name and they stack: "live remix" loses 7 + 15.
+            Relevance -= 17
             Dim str = Name.ToLower()
             If (str.Contains("remix") Or str.Contains("rmx")) Then
                 Relevance -= 15
@@ -327,32 +325,30 @@ Public MustInherit Class SearchResult
         Dim speed As Integer
         Dim reliabilityPercent As Integer
 
-        Dim current = Me
-
-        item.SubItems.Add(current.RelevanceText)
-        speed = current.DownloadSpeed
-        reliabilityPercent = current.Reliability
-        Dim controlText = SystemColors.ControlText
-        Dim avgText = SystemColors.ControlText
+        item.SubItems.Add(RelevanceText)
+        speed = DownloadSpeed
+        reliabilityPercent = Reliability
+        Dim speedColor = SystemColors.ControlText
+        Dim reliabilityColor = SystemColors.ControlText
         If (Bootstrap.Settings().ShowSongStatsColors) Then
             If speed = -1 Then
-                controlText = Color.Red
+                speedColor = Color.Red
             End If
             If speed > 0 Then
                 ' Red fades toward black as speed rises, capped at 100. For example, 10 KB/s gives
                 ' 173 and 100 gives 2.
-                controlText = Color.FromArgb(CInt(192 - (Math.Min(speed, 100) * 1.9)), 0, 0)
+                speedColor = Color.FromArgb(CInt(192 - (Math.Min(speed, 100) * 1.9)), 0, 0)
 
             End If
             If reliabilityPercent > 0 Then
                 ' Red fades toward black as reliability rises. 40% or less gives 216, 76% gives 86
                 ' and 100% gives 0.
-                avgText = Color.FromArgb(CInt(3.6 * (60 - Math.Max(reliabilityPercent - 40, 0))), 0, 0)
+                reliabilityColor = Color.FromArgb(CInt(3.6 * (60 - Math.Max(reliabilityPercent - 40, 0))), 0, 0)
             End If
         End If
-        item.SubItems.Add(New ListViewItem.ListViewSubItem() With {.Text = If(speed = -1, "very slow", If(speed = 0, String.Empty, speed.ToString() + " KB/sec")), .ForeColor = controlText})
-        item.SubItems.Add(New ListViewItem.ListViewSubItem() With {.Text = If(reliabilityPercent = 0, String.Empty, reliabilityPercent.ToString() + "%"), .ForeColor = avgText})
-        item.SubItems.Add(current.SearchEngine.DisplayName)
+        item.SubItems.Add(New ListViewItem.ListViewSubItem() With {.Text = If(speed = -1, "very slow", If(speed = 0, String.Empty, speed.ToString() + " KB/sec")), .ForeColor = speedColor})
+        item.SubItems.Add(New ListViewItem.ListViewSubItem() With {.Text = If(reliabilityPercent = 0, String.Empty, reliabilityPercent.ToString() + "%"), .ForeColor = reliabilityColor})
+        item.SubItems.Add(SearchEngine.DisplayName)
     End Sub
 
 End Class

@@ -25,7 +25,7 @@ Public Class TextTokenizer
 
         For i = 0 To query.Length - 1
             Dim ch As Char = query(i)
-            Dim oo As Boolean
+            Dim endsWord As Boolean
             ' Letters and digits build a word; any other character ends the current one.
             If Char.IsLetter(ch) OrElse Char.IsDigit(ch) Then
                 If wordStarted Then
@@ -36,15 +36,15 @@ Public Class TextTokenizer
                 ' An OtherLetter character such as a CJK ideograph is appended and then closes the
                 ' word, so each one becomes its own word: "日本" gives "日" and "本".
                 If Char.GetUnicodeCategory(ch) <> OtherLetter Then
-                    oo = False
+                    endsWord = False
                 Else
-                    oo = True
+                    endsWord = True
                 End If
 
             Else
-                oo = True
+                endsWord = True
             End If
-            If oo Then
+            If endsWord Then
                 If currentWord IsNot Nothing Then
                     words.Add(currentWord.ToString())
                     currentWord = Nothing

@@ -5,7 +5,7 @@ Imports System.Text
 Public Class TopinWebSearch
     Inherits SearchProvider
 
-    Shared usel() As String = {"•", "~", "ღ", "ι", "ܓ"}
+    Shared DecorativeSymbols() As String = {"•", "~", "ღ", "ι", "ܓ"}
 
     ''' <summary>
     ''' Fetches the first results page, drops repeated hits and adds one P3pSource per hit that has
@@ -58,7 +58,7 @@ Public Class TopinWebSearch
             If length.Ticks = 0 Then Continue For
 
             Dim title As String = Http.GetStringWithoutEntites(u.GetBetween(""">", "</a>", False))
-            title = RemoveUsel(title, sb)
+            title = RemoveDecorativeSymbols(title, sb)
 
             Dim words() As String = TextTokenizer.SplitWords(title)
             Array.Sort(words)
@@ -84,10 +84,10 @@ Public Class TopinWebSearch
     End Sub
 
     ''' <summary>
-    ''' Drops every OtherSymbol character, then the usel strings. sb is cleared first so one builder
+    ''' Drops every OtherSymbol character, then the DecorativeSymbols strings. sb is cleared first so one builder
     ''' serves every title in a search.
     ''' </summary>
-    Private Shared Function RemoveUsel(ByVal s As String, ByVal sb As StringBuilder) As String
+    Private Shared Function RemoveDecorativeSymbols(ByVal s As String, ByVal sb As StringBuilder) As String
         sb.Length = 0
         For i As Integer = 0 To s.Length - 1
             Dim ch As Char = s(i)
@@ -95,6 +95,6 @@ Public Class TopinWebSearch
                 sb.Append(ch)
             End If
         Next i
-        Return HtmlSlicer.ReplaceAny(sb.ToString(), True, usel)
+        Return HtmlSlicer.ReplaceAny(sb.ToString(), True, DecorativeSymbols)
     End Function
 End Class
