@@ -19,8 +19,7 @@ Public Class AmazonResolver
             Throw CancellationErrors.CanceledError
         End If
         page = Http.GetString(mediaUrl, False, Nothing)
-        Dim result = Uri.UnescapeDataString(HtmlSlicer.After(page, "&URL=", False))
-        Return result
+        Return Uri.UnescapeDataString(HtmlSlicer.After(page, "&URL=", False))
     End Function
 
 End Class

@@ -15,12 +15,12 @@ Public Class SosoSearch
             ' Fields are "@"-separated: 0 title, 2 album, 4 artist, 6 size, 14 the link list. A
             ' row with fewer than 15 fields throws.
             Dim s() As String = t.GetBetween("@@", ">", False).Split("@"c)
-            Dim sdw = New HtmlChunker(s(14), "http://", ";")
+            Dim links = New HtmlChunker(s(14), "http://", ";")
 
             Dim link As String = Nothing
             ' Takes the first link that is not .wma and whose host does not match
             ' MatchesInstantFix.
-            For Each v In sdw
+            For Each v In links
 
                 Dim absuri = "http://" & v.AsString
                 If absuri.EndsWith(".wma") Then Continue For
@@ -39,13 +39,13 @@ Public Class SosoSearch
 
             ' Links containing "@" are dropped, but only after being recorded in already.
             If link.Contains("@") Then Continue For
-            Dim lol As New UrlSource(link)
-            lol.Title = s(0)
-            lol.Album = s(2)
-            lol.Artist = s(4)
+            Dim source As New UrlSource(link)
+            source.Title = s(0)
+            source.Album = s(2)
+            source.Artist = s(4)
             ' An empty size field gives 0.
-            lol.FileSize = If(s(6) = String.Empty, 0, CInt(s(6)))
-            Add(lol, False)
+            source.FileSize = If(s(6) = String.Empty, 0, CInt(s(6)))
+            Add(source, False)
 
         Next t
 

@@ -12,14 +12,14 @@ Public Class TagooSearch
         "http://tagoo.ru/en/search.php?for=audio&search=" & Uri.EscapeDataString(Me.Query), _
         "play_id=""", False, Nothing)
 
-        For Each lol In spl
+        For Each chunk In spl
 
             ' The fileinfo text holds year, bitrate, length and size, each cut out by its
             ' neighbouring text, e.g. bitrate between ", " and " Kbps".
-            Dim rx = lol.Between("fileinfo"">", "<", False)
+            Dim fileInfo = chunk.Between("fileinfo"">", "<", False)
 
-            Add(New UrlSource("http://" & lol.GetBetween("href=""http://", """", False)) With {.Title = Http.GetStringWithoutEntites(lol.GetBetween("sp_download"">", "</a>", False)), .Artist = Http.GetStringWithoutEntites(lol.GetBetween("taginfo_artist"" title=""", """", True)), .Album = Http.GetStringWithoutEntites(lol.GetBetween("album=on"" title=""", """", True)), .Year = rx.GetBetween("Year: ", " ", True), .Bitrate = ExtractBitrate(rx, ", ", " Kbps"), .Duration = ExtractLength(rx, "b, ", ", "), .FileSize = ExtractFilesize(rx, "bps, ", ",", True)}, False)
-        Next lol
+            Add(New UrlSource("http://" & chunk.GetBetween("href=""http://", """", False)) With {.Title = Http.GetStringWithoutEntites(chunk.GetBetween("sp_download"">", "</a>", False)), .Artist = Http.GetStringWithoutEntites(chunk.GetBetween("taginfo_artist"" title=""", """", True)), .Album = Http.GetStringWithoutEntites(chunk.GetBetween("album=on"" title=""", """", True)), .Year = fileInfo.GetBetween("Year: ", " ", True), .Bitrate = ExtractBitrate(fileInfo, ", ", " Kbps"), .Duration = ExtractLength(fileInfo, "b, ", ", "), .FileSize = ExtractFilesize(fileInfo, "bps, ", ",", True)}, False)
+        Next chunk
 
     End Sub
 

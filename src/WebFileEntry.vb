@@ -30,15 +30,14 @@ Public Class WebFileEntry
     ''' there.
     ''' </summary>
     Public Overrides Sub Preview(owner As System.Windows.Forms.IWin32Window)
-        Dim folder As String = Me.RawURL
         Dim file As String = Nothing
         Dim result As Integer = SaveDialogHelper.ShowSaveDialog(Me.Name, file, "File|*.*", 1, owner)
         ' The log line is written before the result check, so a dialog returning 0 is logged too.
         Bootstrap.WriteLog("Download: " & Me.Name & " from " & Me.RawURL)
         ' A dialog result of 0 ends here and no download is created.
         If result = 0 Then Return
-        Dim mp3 As New FileDownloader(folder, file)
-        Dim queued As New DownloadHandle(mp3, Nothing)
+        Dim downloader As New FileDownloader(Me.RawURL, file)
+        Dim queued As New DownloadHandle(downloader, Nothing)
     End Sub
 
     ''' <summary>
