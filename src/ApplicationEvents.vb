@@ -23,7 +23,7 @@ Namespace My
         Protected Overrides Sub OnCreateMainForm()
             ShutdownStyle = ApplicationServices.ShutdownMode.AfterAllFormsClose
             If CommandLineArgs.Contains("/AutomaticMode") Then
-                MyBase.MainForm = New AutoDownloadForm(CType(Nothing, HistoryForm))
+                MyBase.MainForm = New AutoDownloadForm(Nothing)
             Else
                 MyBase.MainForm = New HistoryForm(CommandLineArgs.Contains("/DownloadFromYouTube"))
             End If

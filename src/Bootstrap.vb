@@ -16,17 +16,17 @@ Imports System.Collections.Specialized
 ''' </summary>
 Module Bootstrap
     Private _context As ApplicationInfo
-    Private _settings As RegistrySettings
+    Private _settings As AppSettings
     Private logInitialized As Boolean
     Private logWriter As StreamWriter
     Private statsFilePath As String
     Private JumplistInitTimer As System.Windows.Forms.Timer
     Private statsUploaderTimer As System.Timers.Timer
-    Private JumplistTop40OnlineGarbefen As String
-    Private JumplistCacheOnlineGarbefen As String
-    Private JumplistTop40 As String
+    Private AutomaticModeTaskTitle As String
+    Private DownloadFromYouTubeTaskTitle As String
+    Private RecentCategoryTitle As String
     Private statsWriter As StreamWriter
-    Private statLockInit As Boolean
+    Private statsInitialized As Boolean
     Private ReadOnly JumplistLock As New Object
     Private ReadOnly StatLock As New Object
 
@@ -44,7 +44,7 @@ Module Bootstrap
 
     Public ReadOnly Property Settings As AppSettings
         Get
-            Return DirectCast(_settings, AppSettings)
+            Return _settings
         End Get
     End Property
 
@@ -137,7 +137,7 @@ Module Bootstrap
                 statsWriter.Close()
                 statsWriter = Nothing
                 ' The next LogStat opens a new Stats.dat.
-                statLockInit = False
+                statsInitialized = False
                 File.Delete(statsFilePath)
             End If
         End SyncLock
@@ -180,17 +180,17 @@ Module Bootstrap
     End Sub
 
     Public Sub ShowHiddenForm()
-        Dim qt As New Form
-        qt.WindowState = FormWindowState.Minimized
-        qt.Show()
+        Dim form As New Form
+        form.WindowState = FormWindowState.Minimized
+        form.Show()
 
-        InitializePaths()
+        InitializeJumpList()
     End Sub
 
-    Public Sub InitializePaths()
-        JumplistTop40OnlineGarbefen = StringResources.JumpListAutomaticMode
-        JumplistCacheOnlineGarbefen = StringResources.JumpListDownloadFromYoutube
-        JumplistTop40 = StringResources.JumpListRecent
+    Public Sub InitializeJumpList()
+        AutomaticModeTaskTitle = StringResources.JumpListAutomaticMode
+        DownloadFromYouTubeTaskTitle = StringResources.JumpListDownloadFromYoutube
+        RecentCategoryTitle = StringResources.JumpListRecent
 
         ' Called directly, so the jump list is built on the caller's thread, unlike
         ' RefreshJumpList.
@@ -201,11 +201,11 @@ Module Bootstrap
         ' After the throttle, Next(30) picks one of 0..29 and only one value passes, so the
         ' launcher runs on about 1 in 30 qualifying starts.
         If Context.HelpImproveThrottle(1) Then
-            Dim b As New Random()
-            If b.Next(30) = 7 Then
-                Dim demotest = System.IO.Path.GetDirectoryName(Application.ExecutablePath) & "\GarbefenJumplistLauncher.exe"
+            Dim generator As New Random()
+            If generator.Next(30) = 7 Then
+                Dim launcher = System.IO.Path.GetDirectoryName(Application.ExecutablePath) & "\GarbefenJumplistLauncher.exe"
                 Try
-                    Process.Start(demotest, "/SchedulePerformanceTest")
+                    Process.Start(launcher, "/SchedulePerformanceTest")
                 Catch ex As Exception
                 End Try
 
@@ -243,9 +243,9 @@ Module Bootstrap
     End Sub
 
     Public Sub RefreshJumpList()
-        JumplistTop40OnlineGarbefen = StringResources.JumpListAutomaticMode
-        JumplistCacheOnlineGarbefen = StringResources.JumpListDownloadFromYoutube
-        JumplistTop40 = StringResources.JumpListRecent
+        AutomaticModeTaskTitle = StringResources.JumpListAutomaticMode
+        DownloadFromYouTubeTaskTitle = StringResources.JumpListDownloadFromYoutube
+        RecentCategoryTitle = StringResources.JumpListRecent
 
         ' The rebuild runs off the calling thread. JumplistLock stops two rebuilds from running at
         ' once.
@@ -261,26 +261,26 @@ Module Bootstrap
         SyncLock JumplistLock
             Try
                 Dim appJumpList = JumpList.CreateJumpList()
-                Dim recentCategory = New JumpListCustomCategory(JumplistTop40)
+                Dim recentCategory = New JumpListCustomCategory(RecentCategoryTitle)
 
                 Dim launcher = System.IO.Path.GetDirectoryName(Application.ExecutablePath) & "\GarbefenJumplistLauncher.exe"
                 Dim mainapp = System.Windows.Forms.Application.ExecutablePath
 
-                Dim itemsS = CStr(Settings("RecentItems"))
+                Dim storedItems = CStr(Settings("RecentItems"))
                 Dim items As List(Of String)
-                If String.IsNullOrEmpty(itemsS) Then
+                If String.IsNullOrEmpty(storedItems) Then
                     items = New List(Of String)()
                 Else
-                    items = itemsS.Split("|"c).ToList()
+                    items = storedItems.Split("|"c).ToList()
                 End If
 
                 ' Keeps the first 30 entries whose files still exist, newest first. Empty or
                 ' missing paths drop out.
-                Dim itemsA = items.Where(AddressOf IsFileAvailable).Take(30).ToArray()
+                Dim existingItems = items.Where(AddressOf IsFileAvailable).Take(30).ToArray()
 
                 ' The trimmed list is written back, so deleted files leave RecentItems
                 ' permanently.
-                Settings("RecentItems") = String.Join("|", itemsA)
+                Settings("RecentItems") = String.Join("|", existingItems)
 
                 Dim maxJumplistItem As Integer
 
@@ -288,36 +288,36 @@ Module Bootstrap
                 ' applies when the value is absent.
                 maxJumplistItem = CInt(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\Explorer\Advanced", "Start_JumpListItems", 10))
 
-                Dim students(itemsA.Length - 1) As IJumpListItem
-                For n = 0 To itemsA.Length - 1
-                    Dim item = itemsA(n)
+                Dim links(existingItems.Length - 1) As IJumpListItem
+                For n = 0 To existingItems.Length - 1
+                    Dim item = existingItems(n)
                     ' A limit of 0 adds no links.
                     If maxJumplistItem = 0 Then Exit For
                     maxJumplistItem -= 1
 
-                    Dim tt = New JumpListLink(launcher, Path.GetFileNameWithoutExtension(item))
+                    Dim link = New JumpListLink(launcher, Path.GetFileNameWithoutExtension(item))
                     ' The path reaches the launcher as Base64 of its UTF-16 bytes, so spaces,
                     ' quotes and non-ASCII characters survive the command line. For example, "a"
                     ' becomes bytes 61 00, which encode as "YQA=".
-                    tt.Arguments = Convert.ToBase64String(System.Text.Encoding.Unicode.GetBytes(item))
+                    link.Arguments = Convert.ToBase64String(System.Text.Encoding.Unicode.GetBytes(item))
 
                     ' The handler icon string may be "file,index", split at the last comma.
                     ' "C:\x\p.exe,2" gives file "C:\x\p.exe" and index 2; with no comma the index
                     ' is 0. A non-numeric index makes CInt throw, which lands in the outer Catch.
-                    Dim ext As String = ShellLauncher.GetFileTypeIcon(Path.GetExtension(item))
-                    If ext IsNot Nothing Then
-                        Dim icon_split As Integer = ext.LastIndexOf(","c)
-                        If icon_split = -1 Then
-                            tt.IconReference = New IconReference(ext, 0)
+                    Dim iconLocation As String = ShellLauncher.GetFileTypeIcon(Path.GetExtension(item))
+                    If iconLocation IsNot Nothing Then
+                        Dim commaIndex As Integer = iconLocation.LastIndexOf(","c)
+                        If commaIndex = -1 Then
+                            link.IconReference = New IconReference(iconLocation, 0)
                         Else
-                            tt.IconReference = New IconReference(ext.Substring(0, icon_split), CInt(ext.Substring(icon_split + 1)))
+                            link.IconReference = New IconReference(iconLocation.Substring(0, commaIndex), CInt(iconLocation.Substring(commaIndex + 1)))
                         End If
                     End If
 
-                    students(n) = tt
+                    links(n) = link
                 Next
 
-                recentCategory.AddJumpListItems(students)
+                recentCategory.AddJumpListItems(links)
 
                 ' The recent category is added only when Explorer's Start_ShowRecentDocs is
                 ' nonzero (1 when absent).
@@ -326,11 +326,11 @@ Module Bootstrap
                 End If
 
                 ' Task icons use resource indexes 1 and 2 of the main executable.
-                appJumpList.AddUserTasks(New JumpListTask() {New JumpListLink(mainapp, JumplistTop40OnlineGarbefen) With { _
+                appJumpList.AddUserTasks(New JumpListTask() {New JumpListLink(mainapp, AutomaticModeTaskTitle) With { _
                     .Arguments = "/AutomaticMode", .IconReference = New IconReference(mainapp, 1)}})
 
 
-                appJumpList.AddUserTasks(New JumpListTask() {New JumpListLink(mainapp, JumplistCacheOnlineGarbefen) With { _
+                appJumpList.AddUserTasks(New JumpListTask() {New JumpListLink(mainapp, DownloadFromYouTubeTaskTitle) With { _
                     .Arguments = "/DownloadFromYouTube", .IconReference = New IconReference(mainapp, 2)}})
                 Try
                     ' Access denied on refresh is ignored and is not counted as an error.
@@ -349,20 +349,20 @@ Module Bootstrap
     End Sub
 
     Private Sub UploadStats()
-        Dim helpers As NameValueCollection
+        Dim values As NameValueCollection
         SyncLock StatLock
-            Dim statsd As New IO.DirectoryInfo(StatsQueueFolder)
+            Dim queueFolder As New IO.DirectoryInfo(StatsQueueFolder)
 
             ' Each queued file is uploaded, then deleted. If an upload throws, the loop stops and
             ' that file and the rest remain for a later attempt.
-            For Each statsFile In statsd.GetFiles()
-                helpers = New NameValueCollection
+            For Each statsFile In queueFolder.GetFiles()
+                values = New NameValueCollection
                 ' The StatsName is the file name without ".dat", which is the tick stamp given
                 ' when the file was queued.
-                helpers.Add("StatsName", statsFile.Name.Replace(".dat", String.Empty))
-                helpers.Add("StatsData", File.ReadAllText(statsFile.FullName))
+                values.Add("StatsName", statsFile.Name.Replace(".dat", String.Empty))
+                values.Add("StatsData", File.ReadAllText(statsFile.FullName))
 
-                Context.HttpUploadFile("Stats", helpers)
+                Context.HttpUploadFile("Stats", values)
 
                 File.Delete(statsFile.FullName)
             Next
@@ -383,7 +383,7 @@ Module Bootstrap
             ' This block runs on the first call, and again after ClearStats: it rotates the file,
             ' opens the writer and writes the one-time preference stats. The flag is set even if
             ' opening fails, so later calls return at the null check.
-            If Not statLockInit Then
+            If Not statsInitialized Then
                 statsFilePath = Path.Combine(Settings.UserLocalAppData, "Stats.dat")
 
                 Try
@@ -399,10 +399,10 @@ Module Bootstrap
                     statsWriter = New StreamWriter(statsFilePath, True, System.Text.Encoding.UTF8)
                 Catch ex As Exception
                 End Try
-                statLockInit = True
+                statsInitialized = True
 
                 ' These nested LogStat calls re-enter while StatLock is held. SyncLock is
-                ' reentrant on the same thread, and statLockInit is already true, so they skip
+                ' reentrant on the same thread, and statsInitialized is already true, so they skip
                 ' this block.
                 If Not Settings.H_AlwaysUseWindowsMediaPlayer2 AndAlso Context.HelpImproveThrottle(10) Then
                     LogStat("UseDefaultMediaPlayer2", Settings.AlwaysUseWindowsMediaPlayer, ShellLauncher.GetMp3HandlerCommand())
@@ -425,8 +425,7 @@ Module Bootstrap
             statsWriter.Write(message)
             For Each param In params
                 statsWriter.Write(ControlChars.Tab)
-                Dim param_s = Convert.ToString(param, CultureInfo.InvariantCulture)
-                statsWriter.Write(param_s)
+                statsWriter.Write(Convert.ToString(param, CultureInfo.InvariantCulture))
             Next
             statsWriter.Write(vbCrLf)
             statsWriter.Flush()
@@ -448,10 +447,10 @@ Module Bootstrap
         Settings.H_DisabledEngines = True
     End Sub
 
-    Public Function IsEngineEnabled(ByVal dlr As String) As Boolean
+    Public Function IsEngineEnabled(ByVal engineId As String) As Boolean
         ' An engine counts as disabled only when "Disable-<name>" converts to 1. A missing value
         ' converts to 0, which means enabled.
-        Return Not (CInt(Settings("Disable-" & dlr)) = 1)
+        Return Not (CInt(Settings("Disable-" & engineId)) = 1)
     End Function
 
     ''' <summary>
