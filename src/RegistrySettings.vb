@@ -20,29 +20,29 @@ Public MustInherit Class RegistrySettings
     ''' Assigning Nothing deletes the value, and a missing name is ignored. Booleans are stored as
     ''' DWord, so they read back as Integer. Any type other than Boolean, String or Integer throws.
     ''' </summary>
-    Default Public Property Item(ByVal A_0 As String) As Object
-        Set(ByVal A_1 As Object)
-            If A_1 Is Nothing Then
+    Default Public Property Item(ByVal name As String) As Object
+        Set(ByVal value As Object)
+            If value Is Nothing Then
                 Try
-                    _RegKey.DeleteValue(A_0)
+                    _RegKey.DeleteValue(name)
                 Catch
                 End Try
                 Return
             End If
             Dim vk As RegistryValueKind
-            If TypeOf A_1 Is Boolean Then
+            If TypeOf value Is Boolean Then
                 vk = RegistryValueKind.DWord
-            ElseIf TypeOf A_1 Is String Then
+            ElseIf TypeOf value Is String Then
                 vk = RegistryValueKind.String
-            ElseIf TypeOf A_1 Is Integer Then
+            ElseIf TypeOf value Is Integer Then
                 vk = RegistryValueKind.DWord
             Else
-                Throw New Exception("Type not supported in Windows Registry: " & A_1.GetType.FullName)
+                Throw New Exception("Type not supported in Windows Registry: " & value.GetType.FullName)
             End If
-            _RegKey.SetValue(A_0, A_1, vk)
+            _RegKey.SetValue(name, value, vk)
         End Set
         Get
-            Return _RegKey.GetValue(A_0, Nothing)
+            Return _RegKey.GetValue(name, Nothing)
         End Get
     End Property
 
@@ -58,14 +58,15 @@ Public MustInherit Class RegistrySettings
     End Property
 
     ''' <summary>
-    ''' A_1 adds the producer key to the registry path and A_2 adds the producer folder to the app
-    ''' data path. For example, product "Player" with the defaults gives Software\dranotia\Player.
+    ''' useProducerKey adds the producer key to the registry path and useProducerFolder adds the
+    ''' producer folder to the app data path. For example, product "Player" with the defaults gives
+    ''' Software\dranotia\Player.
     ''' </summary>
-    Protected Sub New(ByVal A_0 As String, Optional ByVal A_1 As Boolean = True, Optional ByVal A_2 As _
+    Protected Sub New(ByVal productName As String, Optional ByVal useProducerKey As Boolean = True, Optional ByVal useProducerFolder As _
     Boolean = False)
-        _ProductName = A_0
-        _pathProducerAppData = If(A_2, "\" + _producer, String.Empty)
-        _pathProducerRegistry = If(A_1, "\" + _producer, String.Empty)
+        _ProductName = productName
+        _pathProducerAppData = If(useProducerFolder, "\" + _producer, String.Empty)
+        _pathProducerRegistry = If(useProducerKey, "\" + _producer, String.Empty)
         _pathProductName = "\" + _ProductName
         _UserRegKey = "Software" + _pathProducerRegistry + _pathProductName
         ' The key is created first so that opening it for writing finds it.
@@ -83,12 +84,12 @@ Public MustInherit Class RegistrySettings
         Return String.Join(" ", CStr(CInt(f.WindowState)), CStr(f.Location.X), CStr(f.Location.Y), CStr(f.Size.Width), CStr(f.Size.Height))
     End Function
 
-    Public Sub RestoreFormState(ByVal A_0 As String, ByVal f As Form)
-        Select Case A_0
+    Public Sub RestoreFormState(ByVal state As String, ByVal f As Form)
+        Select Case state
             Case Is = String.Empty
                 Exit Sub
         End Select
-        Dim s As String() = A_0.Split(" "c)
+        Dim s As String() = state.Split(" "c)
         ' Minimized is restored as Normal without its bounds.
         Select Case CInt(s(0))
             Case FormWindowState.Maximized
@@ -101,12 +102,12 @@ Public MustInherit Class RegistrySettings
         f.WindowState = FormWindowState.Normal
     End Sub
 
-    Public Sub SaveSettings(Optional ByVal A_0 As Boolean = False)
-        If A_0 = False Then
-            Dim newv As Integer = Item("ActiveSettingsInstance")
+    Public Sub SaveSettings(Optional ByVal force As Boolean = False)
+        If force = False Then
+            Dim storedInstance As Integer = Item("ActiveSettingsInstance")
             ' Unless forced, stop when another instance has saved since this one loaded, because
             ' the stored token differs.
-            If newv AndAlso newv <> ActiveSettingsInstance Then
+            If storedInstance AndAlso storedInstance <> ActiveSettingsInstance Then
                 Exit Sub
             End If
         End If
