@@ -17,10 +17,10 @@ Public Class UpdateChecker
                     "1"
                 }
             }
-        Dim a = System.Reflection.Assembly.GetExecutingAssembly().Location.ToLower()
-        Dim b = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles).ToLower()
-        Dim value = a.StartsWith(b)
-        values.Add("Installed", If(value, "1", "0"))
+        Dim location = System.Reflection.Assembly.GetExecutingAssembly().Location.ToLower()
+        Dim programFiles = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles).ToLower()
+        Dim isInstalled = location.StartsWith(programFiles)
+        values.Add("Installed", If(isInstalled, "1", "0"))
         Dim response = _app.CallService("CheckUpdates", values)
         SetLastCheckTicks(Now.Ticks)
         RaiseEvent UpdateChecked(Me, EventArgs.Empty)
@@ -42,9 +42,8 @@ Public Class UpdateChecker
         End If
 
         Dim response = operation.GetResult()
-        Dim text = response.GetValue("UpdateAvailable")
-        If (text = "1") Then
-            CheckUpdates(response)
+        If (response.GetValue("UpdateAvailable") = "1") Then
+            OfferUpdate(response)
             Return
         End If
 
@@ -79,7 +78,7 @@ Public Class UpdateChecker
             Return
         End If
 
-        CheckUpdates(response)
+        OfferUpdate(response)
     End Sub
 
     Private Sub CloseUpdateWindow()
@@ -91,12 +90,12 @@ Public Class UpdateChecker
         _updateWindow = Nothing
     End Sub
 
-    Private Sub CheckUpdates(ByVal response As ProtocolResponse)
-        If (_currentlySaying) Then
+    Private Sub OfferUpdate(ByVal response As ProtocolResponse)
+        If (_offeringUpdate) Then
             Return
         End If
 
-        _currentlySaying = True
+        _offeringUpdate = True
         Using dialog = New UpdateDialog(_app.ApplicationName, response.GetValue("UpdateShortText"), response.GetValue("UpdateLongText"), Not (String.IsNullOrEmpty(response.GetValue("UpdateUrl"))))
             If (dialog.ShowDialog() = DialogResult.OK) Then
                 Dim op = New ProgressOperation(Sub(progress As ProgressOperation) UpdateApplicationWorker(progress, response))
@@ -108,29 +107,29 @@ Public Class UpdateChecker
                 CloseUpdateWindow()
             End If
         End Using
-        _currentlySaying = False
+        _offeringUpdate = False
     End Sub
 
     Private Sub UpdateApplicationWorker(ByVal progress As ProgressOperation, ByVal response As ProtocolResponse)
-        Dim item = response.GetValue("UpdateUrl")
-        Dim item2 = response.GetValue("UpdateUrl2")
+        Dim url = response.GetValue("UpdateUrl")
+        Dim url2 = response.GetValue("UpdateUrl2")
         progress.SetActive(True)
         progress.SetEnabled(False)
         Dim installError As Exception = Nothing
-        Dim text = InstallFrom(progress, item, installError)
+        Dim installerPath = DownloadInstaller(progress, url, installError)
         If (progress.IsCancellationRequested) Then
             Throw CancellationErrors.CanceledError
         End If
 
-        If (text Is Nothing AndAlso Not String.IsNullOrEmpty(item2)) Then
-            text = InstallFrom(progress, item2, installError)
+        If (installerPath Is Nothing AndAlso Not String.IsNullOrEmpty(url2)) Then
+            installerPath = DownloadInstaller(progress, url2, installError)
         End If
 
         If (progress.IsCancellationRequested) Then
             Throw CancellationErrors.CanceledError
         End If
 
-        If (text Is Nothing) Then
+        If (installerPath Is Nothing) Then
             Throw installError
         End If
 
@@ -141,14 +140,14 @@ Public Class UpdateChecker
         Catch ex As Exception
         End Try
 
-        Process.Start(text, args)
+        Process.Start(installerPath, args)
         Environment.[Exit](0)
     End Sub
 
-    Private Function InstallFrom(ByVal progress As ProgressOperation, ByVal url As String, ByRef ex As Exception) As String
-        Dim text = IO.Path.GetTempPath() & "\" & _app.ID & "_Update_" & Guid.NewGuid().ToString() & ".exe"
+    Private Function DownloadInstaller(ByVal progress As ProgressOperation, ByVal url As String, ByRef ex As Exception) As String
+        Dim installerPath = IO.Path.GetTempPath() & "\" & _app.ID & "_Update_" & Guid.NewGuid().ToString() & ".exe"
         Try
-            Dim download = New FileDownloader(url, text)
+            Dim download = New FileDownloader(url, installerPath)
             AddHandler download.ProgressChanged, Sub(value As Single) progress.SetProgress(value)
             AddHandler download.EnabledChanged, Sub(value As Boolean) progress.SetEnabled(value)
             download.SetExpectedSize(20000)
@@ -167,7 +166,7 @@ Public Class UpdateChecker
             ex = ex2
             Return Nothing
         End Try
-        Return text
+        Return installerPath
     End Function
 
     Public Function IsAutoCheckEnabled() As Boolean
@@ -197,7 +196,7 @@ Public Class UpdateChecker
     End Sub
 
     Private _app As ApplicationInfo
-    Private _currentlySaying As Boolean
+    Private _offeringUpdate As Boolean
     Private _updateWindow As Form
 
 End Class
