@@ -7,20 +7,20 @@ Public Module HashHelper
     ''' Returns the digest as lowercase hex with two characters per byte, so MD5 always gives 32
     ''' characters.
     ''' </summary>
-    Public Function GetMD5Hash(strBytes() As Byte) As String
+    Public Function GetMD5Hash(bytes() As Byte) As String
         Dim md5Obj As New System.Security.Cryptography.MD5CryptoServiceProvider()
 
-        Dim bytesForHash() As Byte = md5Obj.ComputeHash(strBytes)
+        Dim bytesForHash() As Byte = md5Obj.ComputeHash(bytes)
 
-        Dim s1 As New StringBuilder()
+        Dim hexText As New StringBuilder()
 
 
         For Each b In bytesForHash
 
             ' "x2" pads with a zero, e.g. a byte of 10 becomes "0a", not "a".
-            s1.Append(b.ToString("x2"))
+            hexText.Append(b.ToString("x2"))
         Next
-        Return s1.ToString()
+        Return hexText.ToString()
 
     End Function
     Public Function GetMD5Hash(str As String) As String
@@ -32,19 +32,19 @@ Public Module HashHelper
     ''' <summary>
     ''' Returns the digest as lowercase hex, always 40 characters for SHA-1.
     ''' </summary>
-    Public Function GetSHA1Hash(strBytes() As Byte) As String
+    Public Function GetSHA1Hash(bytes() As Byte) As String
         Dim sha1Obj As New System.Security.Cryptography.SHA1CryptoServiceProvider()
 
-        Dim bytesForHash() As Byte = sha1Obj.ComputeHash(strBytes)
+        Dim bytesForHash() As Byte = sha1Obj.ComputeHash(bytes)
 
-        Dim s1 As New StringBuilder()
+        Dim hexText As New StringBuilder()
 
 
         For Each b In bytesForHash
 
-            s1.Append(b.ToString("x2"))
+            hexText.Append(b.ToString("x2"))
         Next
-        Return s1.ToString()
+        Return hexText.ToString()
     End Function
     Public Function GetSHA1Hash(str As String) As String
         ' Same ASCII rule as GetMD5Hash: each non-ASCII character is hashed as "?".

@@ -1,10 +1,10 @@
 Partial Public Class ShellLauncher
 
-    Private Declare Auto Function FindWindow Lib "user32.dll" (ByVal A_0 As String, ByVal A_1 As String) As IntPtr
-    Private Declare Auto Function SendMessage Lib "user32.dll" (ByVal A_0 As IntPtr, ByVal A_1 As UInteger, ByVal A_2 As IntPtr, ByVal A_3 As IntPtr) As IntPtr
-    Private Declare Unicode Function SHILCreateFromPath Lib "Shell32" (ByVal A_0 As String, ByRef A_1 As IntPtr, ByRef A_2 As Integer) As Integer
-    Private Declare Sub ILFree Lib "Shell32" (ByVal A_0 As IntPtr)
-    Private Declare Function SHOpenFolderAndSelectItems Lib "Shell32" (ByVal A_0 As IntPtr, ByVal A_1 As UInteger, ByVal A_2 As IntPtr, ByVal A_3 As Integer) As IntPtr
+    Private Declare Auto Function FindWindow Lib "user32.dll" (ByVal className As String, ByVal windowName As String) As IntPtr
+    Private Declare Auto Function SendMessage Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal msg As UInteger, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
+    Private Declare Unicode Function SHILCreateFromPath Lib "Shell32" (ByVal path As String, ByRef pidl As IntPtr, ByRef attributes As Integer) As Integer
+    Private Declare Sub ILFree Lib "Shell32" (ByVal pidl As IntPtr)
+    Private Declare Function SHOpenFolderAndSelectItems Lib "Shell32" (ByVal folderPidl As IntPtr, ByVal itemCount As UInteger, ByVal itemPidls As IntPtr, ByVal flags As Integer) As IntPtr
 
 
     Shared Sub OpenInBrowser(ByVal link As String)
@@ -56,25 +56,25 @@ Partial Public Class ShellLauncher
 
     Private Shared Sub CloseAutoCloseWMP()
         Try
-            Dim w = FindWindow("#32770", "Windows Media Player")
-            If w = IntPtr.Zero Then Exit Sub
+            Dim window = FindWindow("#32770", "Windows Media Player")
+            If window = IntPtr.Zero Then Exit Sub
             ' &H10 is WM_CLOSE, sent to a dialog-class window titled "Windows Media Player".
-            SendMessage(w, &H10, IntPtr.Zero, IntPtr.Zero)
+            SendMessage(window, &H10, IntPtr.Zero, IntPtr.Zero)
         Catch ex As Exception
         End Try
     End Sub
 
 
     Shared Function GetCompatibleMp3Command() As String
-        Dim c = GetMp3HandlerCommand()
-        If String.IsNullOrEmpty(c) Then Return Nothing
-        Dim w = c.ToLower()
+        Dim command = GetMp3HandlerCommand()
+        If String.IsNullOrEmpty(command) Then Return Nothing
+        Dim lowerCommand = command.ToLower()
         ' Zune, iTunes and ehshell handlers count as incompatible, which sends playback to Windows
         ' Media Player.
-        If w.Contains("zune") Then Return Nothing
-        If w.Contains("itunes") Then Return Nothing
-        If w.Contains("ehshell") Then Return Nothing
-        Return c
+        If lowerCommand.Contains("zune") Then Return Nothing
+        If lowerCommand.Contains("itunes") Then Return Nothing
+        If lowerCommand.Contains("ehshell") Then Return Nothing
+        Return command
     End Function
 
     Shared Function GetMp3HandlerCommand() As String
@@ -82,17 +82,17 @@ Partial Public Class ShellLauncher
             Dim type = CStr(Microsoft.Win32.Registry.GetValue("HKEY_CLASSES_ROOT\.mp3", String.Empty, Nothing))
 
             'http://social.technet.microsoft.com/Forums/nl/mdopsteamtbls/thread/e9b72b40-a691-4dd7-8cf3-4e75bf672170
-            Dim ch = CStr(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts\.mp3\UserChoice", "Progid", Nothing))
+            Dim userChoice = CStr(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts\.mp3\UserChoice", "Progid", Nothing))
             ' The per-user UserChoice Progid overrides the HKCR\.mp3 default whenever it is set.
-            If Not String.IsNullOrEmpty(ch) Then type = ch
+            If Not String.IsNullOrEmpty(userChoice) Then type = userChoice
 
             If String.IsNullOrEmpty(type) Then Return Nothing
-            Dim v = CStr(Microsoft.Win32.Registry.GetValue("HKEY_CLASSES_ROOT\" & type & "\Shell", String.Empty, Nothing))
+            Dim verb = CStr(Microsoft.Win32.Registry.GetValue("HKEY_CLASSES_ROOT\" & type & "\Shell", String.Empty, Nothing))
             ' An empty default verb under Shell falls back to "open", and an empty command for
             ' that verb falls back to "play".
-            If String.IsNullOrEmpty(v) Then v = "open"
+            If String.IsNullOrEmpty(verb) Then verb = "open"
 
-            Dim command = CStr(Microsoft.Win32.Registry.GetValue("HKEY_CLASSES_ROOT\" & type & "\Shell\" & v & "\Command", String.Empty, Nothing))
+            Dim command = CStr(Microsoft.Win32.Registry.GetValue("HKEY_CLASSES_ROOT\" & type & "\Shell\" & verb & "\Command", String.Empty, Nothing))
             If String.IsNullOrEmpty(command) Then command = CStr(Microsoft.Win32.Registry.GetValue("HKEY_CLASSES_ROOT\" & type & "\Shell\play\Command", String.Empty, Nothing))
             If String.IsNullOrEmpty(command) Then Return Nothing
 
@@ -115,23 +115,22 @@ Partial Public Class ShellLauncher
     Public Shared Function GetFileTypeIcon(ByVal extension As String) As String
         ' extension needs its leading dot, as in ".mp3".
         Dim type = CStr(Microsoft.Win32.Registry.GetValue("HKEY_CLASSES_ROOT\" & extension, String.Empty, Nothing))
-        Dim ch = CStr(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts\" & extension & "\UserChoice", "Progid", Nothing))
-        If Not String.IsNullOrEmpty(ch) Then type = ch
+        Dim userChoice = CStr(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts\" & extension & "\UserChoice", "Progid", Nothing))
+        If Not String.IsNullOrEmpty(userChoice) Then type = userChoice
         If String.IsNullOrEmpty(type) Then Return Nothing
-        Dim value = CStr(Microsoft.Win32.Registry.GetValue("HKEY_CLASSES_ROOT\" & type & "\DefaultIcon", String.Empty, Nothing))
-        Return value
+        Return CStr(Microsoft.Win32.Registry.GetValue("HKEY_CLASSES_ROOT\" & type & "\DefaultIcon", String.Empty, Nothing))
     End Function
 
     Shared Sub SelectFileInExplorer(ByVal file As String)
         Try
             Dim pidl As IntPtr
             Dim sfgao As Integer
-            Dim hr = SHILCreateFromPath(file, pidl, sfgao)
+            SHILCreateFromPath(file, pidl, sfgao)
 
             ' A zero pidl means the path could not be parsed, so this throws to reach the explorer
             ' /select fallback.
             If pidl = 0 Then Throw New Exception
-            Dim res = SHOpenFolderAndSelectItems(pidl, 0, IntPtr.Zero, 0)
+            SHOpenFolderAndSelectItems(pidl, 0, IntPtr.Zero, 0)
             ILFree(pidl)
         Catch ex As Exception
             Process.Start("explorer.exe", "/select, """ & file & """")
