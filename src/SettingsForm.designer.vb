@@ -34,7 +34,7 @@ Partial Class SettingsForm
         Me.EnableAllButton = New System.Windows.Forms.Button
         Me.SearchEnginesLabel = New System.Windows.Forms.Label
         Me.SearchEnginesListView = New System.Windows.Forms.ListView
-        Me.OptionsTab = New System.Windows.Forms.TabPage
+        Me.SearchTab = New System.Windows.Forms.TabPage
         Me.Mp3QualityComboBox = New System.Windows.Forms.ComboBox
         Me.DefaultActionComboBox = New System.Windows.Forms.ComboBox
         Me.Mp3QualityLabel = New System.Windows.Forms.Label
@@ -53,7 +53,7 @@ Partial Class SettingsForm
         Me.ChangeFolderButton = New System.Windows.Forms.Button
         Me.YoutubeQualityLabel = New System.Windows.Forms.Label
         Me.AutoCloseDownloadWindowCheckBox = New System.Windows.Forms.CheckBox
-        Me.SearchTab = New System.Windows.Forms.TabPage
+        Me.OptionsTab = New System.Windows.Forms.TabPage
         Me.LogFileCheckBox = New System.Windows.Forms.CheckBox
         Me.AudioPlayerWarningLabel = New System.Windows.Forms.Label
         Me.WindowsMediaPlayerRadioButton = New System.Windows.Forms.RadioButton
@@ -73,9 +73,9 @@ Partial Class SettingsForm
         Me.HelpImproveCheckBox = New System.Windows.Forms.CheckBox
         Me.SettingsTabControl.SuspendLayout()
         Me.SearchEnginesTab.SuspendLayout()
-        Me.OptionsTab.SuspendLayout()
-        Me.DownloadsTab.SuspendLayout()
         Me.SearchTab.SuspendLayout()
+        Me.DownloadsTab.SuspendLayout()
+        Me.OptionsTab.SuspendLayout()
         Me.LanguageTab.SuspendLayout()
         Me.LanguagePanel.SuspendLayout()
         Me.RatingGroupBox.SuspendLayout()
@@ -119,9 +119,9 @@ Partial Class SettingsForm
         '
         resources.ApplyResources(Me.SettingsTabControl, "SettingsTabs")
         Me.SettingsTabControl.Controls.Add(Me.SearchEnginesTab)
-        Me.SettingsTabControl.Controls.Add(Me.OptionsTab)
-        Me.SettingsTabControl.Controls.Add(Me.DownloadsTab)
         Me.SettingsTabControl.Controls.Add(Me.SearchTab)
+        Me.SettingsTabControl.Controls.Add(Me.DownloadsTab)
+        Me.SettingsTabControl.Controls.Add(Me.OptionsTab)
         Me.SettingsTabControl.Controls.Add(Me.LanguageTab)
         Me.SettingsTabControl.Controls.Add(Me.HelpImproveTab)
         Me.SettingsTabControl.Name = "SettingsTabs"
@@ -162,18 +162,18 @@ Partial Class SettingsForm
         Me.SearchEnginesListView.UseCompatibleStateImageBehavior = False
         Me.SearchEnginesListView.View = System.Windows.Forms.View.List
         '
-        'OptionsTab
+        'SearchTab
         '
-        resources.ApplyResources(Me.OptionsTab, "tabSearch")
-        Me.OptionsTab.Controls.Add(Me.Mp3QualityComboBox)
-        Me.OptionsTab.Controls.Add(Me.DefaultActionComboBox)
-        Me.OptionsTab.Controls.Add(Me.Mp3QualityLabel)
-        Me.OptionsTab.Controls.Add(Me.DefaultActionLabel)
-        Me.OptionsTab.Controls.Add(Me.SpellCheckCheckBox)
-        Me.OptionsTab.Controls.Add(Me.ShowColorsCheckBox)
-        Me.OptionsTab.Controls.Add(Me.InstallFirefoxAddonLinkLabel)
-        Me.OptionsTab.Name = "tabSearch"
-        Me.OptionsTab.UseVisualStyleBackColor = True
+        resources.ApplyResources(Me.SearchTab, "tabSearch")
+        Me.SearchTab.Controls.Add(Me.Mp3QualityComboBox)
+        Me.SearchTab.Controls.Add(Me.DefaultActionComboBox)
+        Me.SearchTab.Controls.Add(Me.Mp3QualityLabel)
+        Me.SearchTab.Controls.Add(Me.DefaultActionLabel)
+        Me.SearchTab.Controls.Add(Me.SpellCheckCheckBox)
+        Me.SearchTab.Controls.Add(Me.ShowColorsCheckBox)
+        Me.SearchTab.Controls.Add(Me.InstallFirefoxAddonLinkLabel)
+        Me.SearchTab.Name = "tabSearch"
+        Me.SearchTab.UseVisualStyleBackColor = True
         '
         'Mp3QualityComboBox
         '
@@ -298,16 +298,16 @@ Partial Class SettingsForm
         Me.AutoCloseDownloadWindowCheckBox.Name = "chkAutoCloseDownloadWindow"
         Me.AutoCloseDownloadWindowCheckBox.UseVisualStyleBackColor = True
         '
-        'SearchTab
+        'OptionsTab
         '
-        resources.ApplyResources(Me.SearchTab, "tabOptions")
-        Me.SearchTab.Controls.Add(Me.LogFileCheckBox)
-        Me.SearchTab.Controls.Add(Me.AudioPlayerWarningLabel)
-        Me.SearchTab.Controls.Add(Me.WindowsMediaPlayerRadioButton)
-        Me.SearchTab.Controls.Add(Me.DefaultMediaPlayerRadioButton)
-        Me.SearchTab.Controls.Add(Me.SearchUpdatesCheckBox)
-        Me.SearchTab.Name = "tabOptions"
-        Me.SearchTab.UseVisualStyleBackColor = True
+        resources.ApplyResources(Me.OptionsTab, "tabOptions")
+        Me.OptionsTab.Controls.Add(Me.LogFileCheckBox)
+        Me.OptionsTab.Controls.Add(Me.AudioPlayerWarningLabel)
+        Me.OptionsTab.Controls.Add(Me.WindowsMediaPlayerRadioButton)
+        Me.OptionsTab.Controls.Add(Me.DefaultMediaPlayerRadioButton)
+        Me.OptionsTab.Controls.Add(Me.SearchUpdatesCheckBox)
+        Me.OptionsTab.Name = "tabOptions"
+        Me.OptionsTab.UseVisualStyleBackColor = True
         '
         'LogFileCheckBox
         '
@@ -450,12 +450,12 @@ Partial Class SettingsForm
         Me.SettingsTabControl.ResumeLayout(False)
         Me.SearchEnginesTab.ResumeLayout(False)
         Me.SearchEnginesTab.PerformLayout()
-        Me.OptionsTab.ResumeLayout(False)
-        Me.OptionsTab.PerformLayout()
-        Me.DownloadsTab.ResumeLayout(False)
-        Me.DownloadsTab.PerformLayout()
         Me.SearchTab.ResumeLayout(False)
         Me.SearchTab.PerformLayout()
+        Me.DownloadsTab.ResumeLayout(False)
+        Me.DownloadsTab.PerformLayout()
+        Me.OptionsTab.ResumeLayout(False)
+        Me.OptionsTab.PerformLayout()
         Me.LanguageTab.ResumeLayout(False)
         Me.LanguageTab.PerformLayout()
         Me.LanguagePanel.ResumeLayout(False)
@@ -474,7 +474,7 @@ Partial Class SettingsForm
     Friend WithEvents CancelDialogButton As System.Windows.Forms.Button
     Friend WithEvents SettingsTabControl As System.Windows.Forms.TabControl
     Friend WithEvents SearchEnginesTab As System.Windows.Forms.TabPage
-    Friend WithEvents SearchTab As System.Windows.Forms.TabPage
+    Friend WithEvents OptionsTab As System.Windows.Forms.TabPage
     Friend WithEvents DownloadsTab As System.Windows.Forms.TabPage
     Friend WithEvents SearchEnginesListView As System.Windows.Forms.ListView
     Friend WithEvents SearchEnginesLabel As System.Windows.Forms.Label
@@ -497,7 +497,7 @@ Partial Class SettingsForm
     Friend WithEvents HelpImproveCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents ChangeFolderButton As System.Windows.Forms.Button
     Friend WithEvents AutoCloseDownloadWindowCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents OptionsTab As System.Windows.Forms.TabPage
+    Friend WithEvents SearchTab As System.Windows.Forms.TabPage
     Friend WithEvents DefaultActionComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents Mp3QualityLabel As System.Windows.Forms.Label
     Friend WithEvents DefaultActionLabel As System.Windows.Forms.Label
