@@ -62,7 +62,7 @@ Public Class SongsSearchView
     Public Sub FocusResultsList()
         ResultsList.Focus()
     End Sub
-    Public Sub OpenSelected()
+    Public Sub DownloadSelected()
         ' Session is Nothing under the parameterless constructor; the counters are then skipped.
         If Me.Session IsNot Nothing Then
             Me.Session._downloadCount += 1
@@ -70,7 +70,7 @@ Public Class SongsSearchView
         ' Requires a selection; SelectedResult is Nothing otherwise.
         SelectedResult.Preview(Me)
     End Sub
-    Private Sub DownloadFile()
+    Private Sub PlaySelected()
         If Me.Session IsNot Nothing Then
             Me.Session._playCount += 1
         End If
@@ -78,7 +78,7 @@ Public Class SongsSearchView
         Me.Changes.StopPreview()
         SelectedResult.Play(Me)
     End Sub
-    Private Sub AddFile()
+    Private Sub PreviewSelected()
         If Me.Session IsNot Nothing Then
             Me.Session._previewCount += 1
         End If
@@ -108,24 +108,24 @@ Public Class SongsSearchView
         SeparatorMenuItem.Visible = file.CanCopyURL
     End Sub
 
-    Private Sub mnuFileAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SecondaryMenuItem.Click
+    Private Sub SecondaryMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SecondaryMenuItem.Click
         Dim m0 As SearchResult = SelectedResult
 
         If Bootstrap.Settings.DefaultActionDownload Then
-            Me.DownloadFile()
+            Me.PlaySelected()
         Else
-            Me.OpenSelected()
+            Me.DownloadSelected()
         End If
     End Sub
 
-    Private Sub mnuFileDownload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DownloadMp3MenuItem.Click
+    Private Sub DownloadMp3MenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DownloadMp3MenuItem.Click
         ' The cast relies on this item being visible only for a PreviewableResult.
         Dim oMP3SongSearch As PreviewableResult = CType(Me.SelectedResult, PreviewableResult)
         oMP3SongSearch.DownloadMp3(Me)
     End Sub
 
-    Private Sub mnuFilePlay_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PreviewMenuItem.Click
-        Me.AddFile()
+    Private Sub PreviewMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PreviewMenuItem.Click
+        Me.PreviewSelected()
     End Sub
     Private Sub mnuFileCopyUrl_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopyUrlMenuItem.Click
         Dim url As String = SelectedResult.ResolveUrl(Me)
@@ -153,9 +153,9 @@ Public Class SongsSearchView
             Return
         End If
         If Not Me.SelectedResult.CanPlay OrElse Bootstrap.Settings.DefaultActionDownload Then
-            Me.OpenSelected()
+            Me.DownloadSelected()
         Else
-            Me.DownloadFile()
+            Me.PlaySelected()
         End If
     End Sub
     Private Sub lstFiles_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ResultsList.SelectedIndexChanged
