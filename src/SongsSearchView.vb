@@ -19,20 +19,18 @@ Public Class SongsSearchView
 
             ' MultiSelect is off, so the first selected item is the only one.
             Dim item As ListViewItem = ResultsList.SelectedItems(0)
-            Dim mp3 As SearchResult = item.Tag
-
-            Return mp3
+            Return item.Tag
         End Get
     End Property
 
-    Public Sub LoadResults(eventArgs As LibraryCollection)
+    Public Sub LoadResults(results As LibraryCollection)
         Dim haveresults As Boolean = False
         ResultsList.BeginUpdate()
         ' Detach the sorter during the bulk add so the list is not re-sorted on every Add;
         ' reassigning it below sorts once.
         Dim tmp As System.Collections.IComparer = ResultsList.ListViewItemSorter
         ResultsList.ListViewItemSorter = Nothing
-        For Each mp3 As SearchResult In eventArgs.Items
+        For Each mp3 As SearchResult In results.Items
             haveresults = True
             Dim item As New ListViewItem(mp3.Name)
             mp3.PopulateListItem(item)
@@ -53,10 +51,10 @@ Public Class SongsSearchView
         ' Add any initialization after the InitializeComponent() call.
         PleaseWaitLabel.Text = StringResources.PleaseWaitLabel()
     End Sub
-    Public Sub New(stats As SearchSession, fileInfos As ItemChanges)
+    Public Sub New(session As SearchSession, changes As ItemChanges)
         Me.New()
-        Me.Session = stats
-        Me.Changes = fileInfos
+        Me.Session = session
+        Me.Changes = changes
     End Sub
 
     Public Sub FocusResultsList()
@@ -109,8 +107,6 @@ Public Class SongsSearchView
     End Sub
 
     Private Sub SecondaryMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SecondaryMenuItem.Click
-        Dim m0 As SearchResult = SelectedResult
-
         If Bootstrap.Settings.DefaultActionDownload Then
             Me.PlaySelected()
         Else
@@ -120,8 +116,8 @@ Public Class SongsSearchView
 
     Private Sub DownloadMp3MenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DownloadMp3MenuItem.Click
         ' The cast relies on this item being visible only for a PreviewableResult.
-        Dim oMP3SongSearch As PreviewableResult = CType(Me.SelectedResult, PreviewableResult)
-        oMP3SongSearch.DownloadMp3(Me)
+        Dim video As PreviewableResult = CType(Me.SelectedResult, PreviewableResult)
+        video.DownloadMp3(Me)
     End Sub
 
     Private Sub PreviewMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PreviewMenuItem.Click
