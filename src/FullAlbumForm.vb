@@ -4,8 +4,6 @@ Public Class FullAlbumForm
 
     Public Sub New(album As Album)
         MyBase.New()
-        Dim boldFont As New Font(Font, FontStyle.Bold)
-
         Me.currentAlbum = album
 
         InitializeComponent()
@@ -96,21 +94,21 @@ Public Class FullAlbumForm
 
             ' The password is shown as text, and again as a link that copies it to the clipboard.
             If location.Password IsNot Nothing Then
-                Dim MP3Size As New Label
-                MP3Size.AutoSize = True
-                MP3Size.Text = String.Format(StringResources.AlbumArchivePassword(), location.Password)
-                MP3Size.Margin = noMargin
-                row.Controls.Add(MP3Size)
+                Dim passwordLabel As New Label
+                passwordLabel.AutoSize = True
+                passwordLabel.Text = String.Format(StringResources.AlbumArchivePassword(), location.Password)
+                passwordLabel.Margin = noMargin
+                row.Controls.Add(passwordLabel)
 
-                Dim MP3Size2 As New ClickableLink(True)
-                MP3Size2.AutoSize = True
-                MP3Size2.Text = String.Format(StringResources.AlbumArchivePasswordCopy(), location.Password)
-                MP3Size2.Margin = noMargin
-                MP3Size2.LinkColor = Drawing.Color.DarkRed
+                Dim copyPasswordLink As New ClickableLink(True)
+                copyPasswordLink.AutoSize = True
+                copyPasswordLink.Text = String.Format(StringResources.AlbumArchivePasswordCopy(), location.Password)
+                copyPasswordLink.Margin = noMargin
+                copyPasswordLink.LinkColor = Drawing.Color.DarkRed
                 ' Each handler captures its own row's password.
                 Dim copyText As String = location.Password
-                AddHandler MP3Size2.LinkClicked, New LinkLabelLinkClickedEventHandler(Sub() Clipboard.SetText(copyText))
-                row.Controls.Add(MP3Size2)
+                AddHandler copyPasswordLink.LinkClicked, New LinkLabelLinkClickedEventHandler(Sub() Clipboard.SetText(copyText))
+                row.Controls.Add(copyPasswordLink)
             End If
 
             LinkFlow.Controls.Add(row)

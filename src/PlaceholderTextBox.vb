@@ -12,14 +12,14 @@ Public Class PlaceholderTextBox
     End Sub
 
 
-    Private _DefaultValueOverride As String = "Search"
+    Private _placeholder As String = "Search"
 
     Public Function GetPlaceholder() As String
-        Return _DefaultValueOverride
+        Return _placeholder
     End Function
 
     Public Sub SetPlaceholder(ByVal value As String)
-        _DefaultValueOverride = value
+        _placeholder = value
     End Sub
 
     Public Overrides Property Text() As String
@@ -53,22 +53,22 @@ Public Class PlaceholderTextBox
         End If
     End Sub
 
-    Private _IsDefaultValueActive As Boolean = True
+    Private _isShowingPlaceholder As Boolean = True
     Public ReadOnly Property IsShowingPlaceholder() As Boolean
         Get
-            Return _IsDefaultValueActive
+            Return _isShowingPlaceholder
         End Get
     End Property
 
-    Private Sub ShowPlaceholder(ByVal A_0 As Boolean)
+    Private Sub ShowPlaceholder(ByVal show As Boolean)
 
         ' Skipped in the designer so the hint is not written into the designer's Text.
         If Me.DesignMode Then
             Return
         End If
-        _IsDefaultValueActive = A_0
+        _isShowingPlaceholder = show
 
-        If A_0 Then
+        If show Then
             ' Built from the current font so that only the style changes.
             Me.Font = New Font(Me.Font, FontStyle.Italic)
             Me.ForeColor = Color.Gray
