@@ -124,8 +124,8 @@ Partial Public Class SettingsForm
     Private Sub OkButton_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles OkButton.Click
         ' Search engine settings
         Dim atLeastOneEnabled As Boolean = False
-        For Each checkedToBeEnabled As ListViewItem In SearchEnginesListView.Items
-            If (checkedToBeEnabled.Checked) Then
+        For Each item As ListViewItem In SearchEnginesListView.Items
+            If (item.Checked) Then
                 atLeastOneEnabled = True
             End If
         Next
@@ -136,10 +136,10 @@ Partial Public Class SettingsForm
             Return
         End If
 
-        For Each checkedToBeEnabled As ListViewItem In SearchEnginesListView.Items
+        For Each item As ListViewItem In SearchEnginesListView.Items
             ' Stored inverted as "Disable-<Name>" = True for each unchecked engine. The Tag set at
             ' load supplies the Name.
-            Bootstrap.Settings("Disable-" & CType(checkedToBeEnabled.Tag, EngineAttribute).EngineId) = Not checkedToBeEnabled.Checked
+            Bootstrap.Settings("Disable-" & CType(item.Tag, EngineAttribute).EngineId) = Not item.Checked
         Next
 
         ' Turning update checks off needs confirmation. On cancel the box is re-checked and the
@@ -209,14 +209,14 @@ Partial Public Class SettingsForm
     End Sub
 
     Private Sub EnableAllButton_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles EnableAllButton.Click
-        For Each checkedToBeEnabled As ListViewItem In SearchEnginesListView.Items
-            checkedToBeEnabled.Checked = True
+        For Each item As ListViewItem In SearchEnginesListView.Items
+            item.Checked = True
         Next
     End Sub
 
     Private Sub DisableAllButton_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles DisableAllButton.Click
-        For Each checkedToBeEnabled As ListViewItem In SearchEnginesListView.Items
-            checkedToBeEnabled.Checked = False
+        For Each item As ListViewItem In SearchEnginesListView.Items
+            item.Checked = False
         Next
     End Sub
 
@@ -233,9 +233,7 @@ Partial Public Class SettingsForm
         Me.ShowRateControls = _PrevLanguageIndex = LanguagesComboBox.SelectedIndex AndAlso CInt(Bootstrap.Settings("Rated-" & LanguageCodes(LanguagesComboBox.SelectedIndex))) <> 1
 
         ' Inject authors
-        Dim InjectString As String = TranslationAuthors(LanguagesComboBox.SelectedIndex)
-        InjectString = InjectString.Replace("|", vbCrLf)
-        Me.TranslatorsTextBox.Text = InjectString
+        Me.TranslatorsTextBox.Text = TranslationAuthors(LanguagesComboBox.SelectedIndex).Replace("|", vbCrLf)
     End Sub
 
     Private WriteOnly Property ShowRateControls() As Boolean
