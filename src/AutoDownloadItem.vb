@@ -143,7 +143,7 @@ Public Class AutoDownloadItem
 
         downloader.AddCompleted(AddressOf OnDownloadFinished)
 
-        If TypeOf Me.Song Is StreamingUrlEntry Then downloader.StartAfter = CType(Me.Song, StreamingUrlEntry).IsUnsupportedHost()
+        If TypeOf Me.Song Is StreamingUrlEntry Then downloader.StartAfter = CType(Me.Song, StreamingUrlEntry).StartAfter
 
         RaiseEvent Started()
         ' Started is raised before the transfer begins.
@@ -259,7 +259,7 @@ Public Class AutoDownloadItem
         If Status = DownloadStatus.Ready Then
             ShellLauncher.OpenWithMediaPlayer(ActualPath)
         Else
-            Me.Song.Play2(Nothing)
+            Me.Song.PlayInPreferredPlayer(Nothing)
         End If
     End Sub
 

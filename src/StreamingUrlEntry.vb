@@ -8,7 +8,7 @@ Public Class StreamingUrlEntry
     ''' Returns the time to wait for before using the link. Direct preview.mp3 links give Nothing;
     ''' otherwise the stored timeout, which may still be unset.
     ''' </summary>
-    Public ReadOnly Property IsUnsupportedHost As Date?
+    Public ReadOnly Property StartAfter As Date?
         Get
             If Me.IsDirectUrl AndAlso Me.ResolveUrl().Contains("preview.mp3") Then
                 Return Nothing
@@ -101,7 +101,7 @@ Public Class StreamingUrlEntry
     End Function
 
 
-    Public Overrides Sub Play2(owner As System.Windows.Forms.IWin32Window)
+    Public Overrides Sub PlayInPreferredPlayer(owner As System.Windows.Forms.IWin32Window)
         ' Playback uses the waiting path, so the player starts only after the stored time.
         Dim url = ResolveUrl(owner, True)
         If url Is Nothing Then Return
@@ -128,7 +128,7 @@ Public Class StreamingUrlEntry
         operation.SetEnabled(False)
         Dim url = ResolveUrl()
 
-        WaitForExpiry(operation, Me.IsUnsupportedHost)
+        WaitForExpiry(operation, Me.StartAfter)
 
 
         Return url

@@ -115,7 +115,7 @@ Public Class UrlSource
         Dim handle As New DownloadHandle(New FileDownloader(StreamingProxy.ResolveStreamUrl(Name, url), file), owner)
     End Sub
 
-    Public Overridable Sub Play2(owner As IWin32Window)
+    Public Overridable Sub PlayInPreferredPlayer(owner As IWin32Window)
         Dim url = ResolveUrl(owner)
         If url Is Nothing Then Return
         ShellLauncher.OpenWithPreferredPlayer(StreamingProxy.ResolveStreamUrl(Name, url))
@@ -144,7 +144,7 @@ Public Class UrlSource
     End Sub
 
     Public Overrides Sub Play(owner As IWin32Window)
-        Play2(owner)
+        PlayInPreferredPlayer(owner)
     End Sub
 
     Public Overrides Sub Enqueue(changes As ItemChanges)

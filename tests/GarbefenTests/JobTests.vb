@@ -76,7 +76,7 @@ Public Class JobTests
         Microsoft.Win32.Registry.SetValue("HKEY_CLASSES_ROOT\GarbefenTest.mp3\Shell\open\Command", String.Empty, """" & player & """ ""%1""")
         Try
             Dim song As New UrlSource("http://media.example.net/a.mp3"" /extra ""b.mp3") With {.Name = "Song"}
-            song.Play2(Nothing)
+            song.PlayInPreferredPlayer(Nothing)
             Dim log = Environment.GetEnvironmentVariable("GARBEFEN_DESKTOP_LOG")
             Dim deadline = Now.AddSeconds(20)
             Do Until (File.Exists(log) AndAlso File.ReadAllText(log).Contains("/extra")) OrElse Now > deadline

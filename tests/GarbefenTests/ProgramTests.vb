@@ -32,7 +32,7 @@ Public Class ProgramTests
         failed.Invoke()
         Assert.True(failed.HasError())
         Assert.Equal("kept", File.ReadAllText(target))
-        Dim download As New FileDownloader(StreamingProxy.ResolveStreamUrl(entry.Name, url), target) With {.StartAfter = entry.IsUnsupportedHost}
+        Dim download As New FileDownloader(StreamingProxy.ResolveStreamUrl(entry.Name, url), target) With {.StartAfter = entry.StartAfter}
         download.Invoke()
         Assert.True(download.IsSucceeded(), If(download.GetError() Is Nothing, "", download.GetError().ToString()))
         Dim info As New Mp3Info()
