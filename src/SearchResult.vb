@@ -104,7 +104,8 @@ Public MustInherit Class SearchResult
         ' extra words against 2 query words gives -4.
         Relevance -= 4 * extraWords / wordCount
         If TypeOf Me Is PreviewableResult Then
-            ' The keyword checks are substring matches on the lower-cased name and they stack: "live remix" loses 7 + 15.
+            ' The keyword checks are substring matches on the lower-cased name and they stack:
+            ' "live remix" loses 7 + 15.
             Relevance -= 17
             Dim str = Name.ToLower()
             If (str.Contains("remix") Or str.Contains("rmx")) Then
